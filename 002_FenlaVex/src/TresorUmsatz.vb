@@ -1678,7 +1678,7 @@ Public Class TresorUmsatz
                 DaReDetail.Fill(DsReDetail, "DT_UmsatzReDetails")
                 ' DataTable holen
                 Dim dt As DataTable = DsReDetail.Tables("DT_UmsatzReDetails")
-                Dim dRowReDetails As DataRow = dt(0)
+                Dim dRowReDetails As DataRow = dt.Rows(0)
                 dRowReDetails("ReAdresse") = sReAdresse_
                 dRowReDetails("KdnFirma") = KdnFirma_
                 dRowReDetails("KdnAdressZusatz") = KdnAdressZusatz_

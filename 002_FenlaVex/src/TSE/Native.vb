@@ -1852,7 +1852,7 @@ Module Native
                             Optional ByVal startDate As Long = 0, _
                             Optional ByVal endDate As Long = MAX_TIME, _
                             Optional ByVal maximumNumberRecords As Integer = 0, _
-                            Optional ByVal streamOrFileName = Nothing)
+                            Optional ByVal streamOrFileName As Object = Nothing)
 
         If streamOrFileName Is Nothing Then
             Dim result As ExportDataReturn
