@@ -19,7 +19,7 @@ Public Class frmKomp
     Private Sub FrmForm1(sender As Object, e As EventArgs) Handles Me.Load
         Try
             pMaster.Controls.Clear()
-            pMaster.Controls.Add(New Uctl_compare())
+            pMaster.Controls.Add(New uctl_comparedb())
             pMaster.Visible = True
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbNewLine & ex.StackTrace)
@@ -29,7 +29,7 @@ Public Class frmKomp
     Private Sub BtnWartung_Click(sender As Object, e As EventArgs) Handles btnWartung.Click
         Try
             pMaster.Controls.Clear()
-            pMaster.Controls.Add(New Uctl_compare())
+            pMaster.Controls.Add(New uctl_comparedb())
             pMaster.Visible = True
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbNewLine & ex.StackTrace)

@@ -16,8 +16,9 @@ Partial Public Class Customer_Display
     Public Sub New()
         Try
             InitializeComponent()
-            Me.FileSystemWatcher.Path = modAllgemein.GetPath
+            ' The filter goes first: Mono's running watcher keeps the filter it had when the path was set.
             Me.FileSystemWatcher.Filter = "*.json"
+            Me.FileSystemWatcher.Path = modAllgemein.GetPath
 
             FGreetingText(WelcomeText.Begruessung)
         Catch ex As Exception

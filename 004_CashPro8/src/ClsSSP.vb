@@ -612,7 +612,7 @@ Public Class ClsSSP
             sPassword(i) = Asc(Right$(strPassword, Len(strPassword) - i + 1))
         Next i
         For i = 1 To Len(strToEncode)
-            strLoesung = strLoesung & Chr$(AddToIndex(Asc(Right$(strToEncode, Len(strToEncode) - i + 1)), VirtPos(i, sPassword)))
+            strLoesung = strLoesung & Chr(AddToIndex(Asc(Right$(strToEncode, Len(strToEncode) - i + 1)), VirtPos(i, sPassword)))
         Next
         EncodeString = strLoesung
     End Function
@@ -626,7 +626,7 @@ Public Class ClsSSP
             sPassword(i) = Asc(Right$(strPassword, Len(strPassword) - i + 1))
         Next i
         For i = 1 To Len(strToDecode)
-            strLoesung = strLoesung & Chr$(GetOfIndex(Asc(Right$(strToDecode, Len(strToDecode) - i + 1)), VirtPos(i, sPassword)))
+            strLoesung = strLoesung & Chr(GetOfIndex(Asc(Right$(strToDecode, Len(strToDecode) - i + 1)), VirtPos(i, sPassword)))
         Next
         DecodeString = strLoesung
     End Function

@@ -1,6 +1,6 @@
 Imports System.IO
 
-Module modFehlerbehandlung
+Public Module modFehlerbehandlung
 
     ''' <summary>
     ''' Appends the message to Errorlog.txt next to the executable, creating the file if needed,

@@ -1,0 +1,139 @@
+' Stand-in for the VBA functions that the Microsoft Access database engine evaluates inside SQL
+' (Now, Format, Left, Right, InStr, CDate, IsDate, IIf, DateSerial, DateAdd), as SQLite functions.
+' JetSql renames them to jet_...; dates are Access day numbers (OLE Automation dates).
+Imports System.Collections.Generic
+Imports System.Globalization
+Imports Microsoft.VisualBasic
+Imports Mono.Data.Sqlite
+
+Namespace Global.System.Data.OleDb
+
+    Friend Module JetFunctions
+        Private registered As Boolean
+
+        Public Sub Register()
+            If registered Then Return
+            registered = True
+            For Each t In GetType(JetFunctions).Assembly.GetTypes()
+                If t.IsSubclassOf(GetType(SqliteFunction)) AndAlso t.Namespace = GetType(JetFunctions).Namespace AndAlso
+                    t.GetCustomAttributes(GetType(SqliteFunctionAttribute), False).Length > 0 Then SqliteFunction.RegisterFunction(t)
+            Next
+        End Sub
+
+        Public Function IsNull(v As Object) As Boolean
+            Return v Is Nothing OrElse TypeOf v Is DBNull
+        End Function
+
+        ''' <summary>A value as a date: day numbers as Access keeps them, or text as CDate reads it.</summary>
+        Public Function ToDate(v As Object) As DateTime
+            If TypeOf v Is String Then
+                Dim d As Double
+                If Double.TryParse(CStr(v), NumberStyles.Float, CultureInfo.InvariantCulture, d) Then Return DateTime.FromOADate(d)
+                Return CDate(v)
+            End If
+            If TypeOf v Is DateTime Then Return CDate(v)
+            Return DateTime.FromOADate(Convert.ToDouble(v))
+        End Function
+
+        Public Function Truth(v As Object) As Boolean
+            If IsNull(v) Then Return False
+            If TypeOf v Is String Then Return CBool(v)
+            Return Convert.ToDouble(v) <> 0
+        End Function
+    End Module
+
+    <SqliteFunction(Name:="jet_now", Arguments:=0, FuncType:=FunctionType.Scalar)>
+    Friend Class JetNow : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return DateTime.Now.ToOADate()
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_date", Arguments:=0, FuncType:=FunctionType.Scalar)>
+    Friend Class JetDateFn : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return DateTime.Today.ToOADate()
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_left", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Friend Class JetLeft : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(0)) Then Return DBNull.Value
+            Return Microsoft.VisualBasic.Left(CStr(args(0)), CInt(args(1)))
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_right", Arguments:=2, FuncType:=FunctionType.Scalar)>
+    Friend Class JetRight : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(0)) Then Return DBNull.Value
+            Return Microsoft.VisualBasic.Right(CStr(args(0)), CInt(args(1)))
+        End Function
+    End Class
+
+    ''' <summary>InStr([start,] text, search), compared as text (ignoring case) as Access does.</summary>
+    <SqliteFunction(Name:="jet_instr", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetInStr : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Dim start = 1
+            If args.Length = 3 Then start = CInt(args(0)) : args = {args(1), args(2)}
+            If IsNull(args(0)) OrElse IsNull(args(1)) Then Return DBNull.Value
+            Return Microsoft.VisualBasic.InStr(start, CStr(args(0)), CStr(args(1)), CompareMethod.Text)
+        End Function
+    End Class
+
+    ''' <summary>Format(value, pattern): a pattern with date parts formats the value as a date.</summary>
+    <SqliteFunction(Name:="jet_format", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetFormat : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(0)) Then Return DBNull.Value
+            Dim fmt = If(args.Length > 1 AndAlso Not IsNull(args(1)), CStr(args(1)), "")
+            If Text.RegularExpressions.Regex.IsMatch(fmt, "[yMdHhns]") OrElse fmt = "" AndAlso TypeOf args(0) Is Double Then
+                Return Microsoft.VisualBasic.Format(ToDate(args(0)), fmt)
+            End If
+            Return Microsoft.VisualBasic.Format(args(0), fmt)
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_cdate", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetCDate : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(0)) Then Return DBNull.Value
+            Return ToDate(args(0)).ToOADate()
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_isdate", Arguments:=1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetIsDate : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(0)) Then Return 0
+            If TypeOf args(0) Is String Then Return If(Microsoft.VisualBasic.IsDate(args(0)), -1, 0)
+            Return -1
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_iif", Arguments:=3, FuncType:=FunctionType.Scalar)>
+    Friend Class JetIIf : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return If(Truth(args(0)), args(1), args(2))
+        End Function
+    End Class
+
+    <SqliteFunction(Name:="jet_dateserial", Arguments:=3, FuncType:=FunctionType.Scalar)>
+    Friend Class JetDateSerial : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            Return DateAndTime.DateSerial(CInt(args(0)), CInt(args(1)), CInt(args(2))).ToOADate()
+        End Function
+    End Class
+
+    ''' <summary>DateAdd(interval, number, date) with the VBA interval letters (yyyy, q, m, d, ww, h, n, s).</summary>
+    <SqliteFunction(Name:="jet_dateadd", Arguments:=3, FuncType:=FunctionType.Scalar)>
+    Friend Class JetDateAdd : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If IsNull(args(2)) Then Return DBNull.Value
+            Return DateAndTime.DateAdd(CStr(args(0)), Convert.ToDouble(args(1)), ToDate(args(2))).ToOADate()
+        End Function
+    End Class
+
+End Namespace
