@@ -38,7 +38,7 @@ Module DbJobs
         Verkauf(t, "U-3", 100, 0)
         Dim r1 = t.TresorUmsatzSave(1, "K1", 3, 0, False, "", 102, 0, lfd, fast)
         Verkauf(t, "U-4", 50, 0)
-        Dim r2 = t.TresorUmsatzSave(1, "K1", 3, 0, False, "", 102, fast)
+        Dim r2 = t.TresorUmsatzSave(1, "K1", 3, 0, False, "", 102, fast, lfd)
         Verkauf(t, "U-5", 20, 0)
         Console.WriteLine($"TresorUmsatzSave(BelegArt 1) = {r1}, {r2}; (BelegArt 2) = {t.TresorUmsatzSave(2, "K1", 3, 0, False, "", 102)}")
         Console.WriteLine("Textlog: " & File.ReadAllLines(Path.Combine(baseDir, "DatLogs", "UmsatzLog" & Format(Now, "ddMMyyyy") & ".txt")).Count(Function(l) l.StartsWith("Umsatzdaten erfolgreich")) & " erfolgreiche Speicherungen")

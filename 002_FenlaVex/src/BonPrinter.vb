@@ -277,7 +277,7 @@ Public Class BonPrinter
             Using qrCodeImage = qrCodeEncoder.Encode(msg)
                 ' Height is rounded up to the next multiple of 24, e.g. a 100 pixel high code
                 ' gives a 120 pixel high bitmap; the extra rows sit below the code.
-                Using qrCodeBW As New Bitmap(qrCodeImage.Width, (qrCodeImage.Height + 23) \ 24 * 24, Imaging.PixelFormat.Format24bppRgb)
+                Using qrCodeBW As New Bitmap(qrCodeImage.Width, ((qrCodeImage.Height + 23) \ 24) * 24, Imaging.PixelFormat.Format24bppRgb)
 
                     ' manually convert to black/white
                     Using gfx = Graphics.FromImage(qrCodeBW)

@@ -536,7 +536,7 @@ Public Class TresorUmsatz
             End If
 
             'ENDE AVR-Abfrage
-            BelegArt = BelegArt + iFastSelect
+            If iFastSelect = 10 + BelegArt Then BelegArt = iFastSelect
             ' Lower bound for the three-day lookup: three days before today, at 00:00:01.
             dFastSelectDate = "#" & Format(DateAdd(DateInterval.Day, -3, Date.Now), "yyyy-MM-dd") & " 00:00:01#"
 

@@ -57,6 +57,8 @@ Partial Class frmFehlermeldung
         'frmFehlermeldung
         '
         Me.AcceptButton = Me.btnSchliessen
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(540, 290)
         Me.Controls.Add(Me.Label1)
         Me.Controls.Add(Me.lblDateTime)

@@ -9,6 +9,7 @@ Public Class frmProgStart
 
     Private WithEvents cSystemEvent As clsSystemCheckEvent = Event_Mangagement()
     Private ReadOnly cProgStart As New clsProgStart
+    Private WithEvents tmrEnde As New Timer With {.Interval = 100}
 
     Public Property BackupPath As String
 
@@ -64,12 +65,15 @@ Public Class frmProgStart
                 Case 1 'PC noch nicht registriert
                     My.Settings.UFBack = "uctl_Reg"
                     Call New clsUserControl().ControlEinblenden(My.Settings.UFBack)
+                    Panel1.Visible = True
                 Case 2 'Registrierungsschlüssel gehört nicht zu diesem PC
                     Panel1.Controls.Clear()
                     Panel1.Controls.Add(New uctl_progcheck)
+                    Panel1.Visible = True
                 Case 3 'Demo- oder Vollversion im Aktivierungszeitraum
                     My.Settings.UFBack = "uctl_RegAblauf"
                     Call New clsUserControl().ControlEinblenden(My.Settings.UFBack)
+                    Panel1.Visible = True
             End Select
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbNewLine & ex.StackTrace)
@@ -103,6 +107,13 @@ Public Class frmProgStart
     Private Sub cSystemEvent_Event_ExitApp(bolExit As Boolean) Handles cSystemEvent.Event_ExitApp
         cProgStart.StartLocked_Delete(FirstDBSave)
         conDatDaten.Close()
+        ' EventExitApp pumps the messages once more after raising the event: the form is closed
+        ' from the message loop, so that the end of the application is not taken by that pump.
+        tmrEnde.Start()
+    End Sub
+
+    Private Sub tmrEnde_Tick(sender As Object, e As EventArgs) Handles tmrEnde.Tick
+        tmrEnde.Stop()
         Me.Close()
     End Sub
 

@@ -142,11 +142,13 @@ Namespace Global.System.Data.OleDb
             Return d.ToOADate().ToString("R", CultureInfo.InvariantCulture)
         End Function
 
-        ''' <summary>@name and ? become @p0, @p1, ... in order; the parameters bind by position.</summary>
+        ''' <summary>@name and ? become @p0, @p1, ...; the parameters bind by position, one to each ?
+        ''' and one to each distinct @name (a name used twice is one parameter, as in Access).</summary>
         Private Function Placeholders(s As String, st As JetStatement) As String
             Dim insertCols As String() = Nothing
             Dim im = Regex.Match(s, "^\s*INSERT\s+INTO\s+\S+(?:\s+IN\s+\x01\d+\x01)?\s*\(([^)]*)\)\s*VALUES\s*\(", RegexOptions.IgnoreCase)
             If im.Success Then insertCols = im.Groups(1).Value.Split(","c)
+            Dim names As New Dictionary(Of String, Integer)(StringComparer.OrdinalIgnoreCase)
             Dim n = 0
             Return Regex.Replace(s, "@[\w@]+|\?", Function(m)
                                                       If m.Value.StartsWith("@@") Then Return m.Value
@@ -157,10 +159,15 @@ Namespace Global.System.Data.OleDb
                                                           Dim b = Regex.Match(s.Substring(0, m.Index), "(" & ColRef & ")\)*\s*(?:=|<>|<=|>=|<|>)\s*\(*$")
                                                           If b.Success Then col = b.Groups(1).Value
                                                       End If
-                                                      If col IsNot Nothing Then col = st.Name(Regex.Replace(col.Trim(), "^.*[.!]", ""))
-                                                      st.ParamColumns.Add(col)
                                                       n += 1
-                                                      Return "@p" & (n - 1)
+                                                      If col IsNot Nothing Then col = st.Name(Regex.Replace(col.Trim(), "^.*[.!]", ""))
+                                                      Dim i As Integer
+                                                      If m.Value = "?" OrElse Not names.TryGetValue(m.Value, i) Then
+                                                          i = st.ParamColumns.Count
+                                                          st.ParamColumns.Add(col)
+                                                          If m.Value <> "?" Then names(m.Value) = i
+                                                      End If
+                                                      Return "@p" & i
                                                   End Function)
         End Function
 

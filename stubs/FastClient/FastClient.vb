@@ -5,7 +5,7 @@ Imports System.IO
 Module FastClient
 
     Sub Main(args As String())
-        Dim sLog As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "FastClient.log")
+        Dim sLog As String = Path.Combine(Path.GetDirectoryName(Reflection.Assembly.GetExecutingAssembly().Location), "FastClient.log")
         File.AppendAllText(sLog, Now.ToString() & " FastClient gestartet: " & String.Join(" ", args) & Environment.NewLine)
     End Sub
 

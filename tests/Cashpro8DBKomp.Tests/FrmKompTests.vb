@@ -18,11 +18,14 @@ Public Class FrmKompTests
     Private Shared Function mono_runtime_set_main_args(argc As Integer, <MarshalAs(UnmanagedType.LPArray, ArraySubType:=UnmanagedType.LPStr)> argv As String()) As Integer
     End Function
 
+    Private Const CashProKey As String = "HKEY_CURRENT_USER\Software\ZalveLio\CashPro\8.0"
     Private Shared ReadOnly Ordner As String = AppDomain.CurrentDomain.BaseDirectory
-    Private Shared ReadOnly Tresor As String = Path.Combine(Ordner, "Datenbanken", "DatUmsatz_Tresor.accdb")
+    Private Shared ReadOnly Daten As String = Path.Combine(Ordner, "Datenbanken")
+    Private Shared ReadOnly Tresor As String = Path.Combine(Daten, "DatUmsatz_Tresor.accdb")
     Private ReadOnly Ziel As String = Path.Combine(Path.GetTempPath(), "dbkomp_" & Guid.NewGuid().ToString("N"))
+    Private ReadOnly sBackendAlt As Object = Registry.GetValue(CashProKey, "BackendDBPath", Nothing)
     Private ReadOnly w As DialogWatcher
-    Private ReadOnly f As frmKomp
+    Private f As frmKomp
 
     Shared Sub New()
         mono_runtime_set_main_args(1, {Path.Combine(Ordner, "Cashpro8DBKomp.exe")})
@@ -31,7 +34,13 @@ Public Class FrmKompTests
     Public Sub New()
         Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
         Directory.CreateDirectory(Ziel)
+        ' FirstDBSave: the backend in the tool's own folder
+        Registry.SetValue(CashProKey, "BackendDBPath", Path.Combine(Daten, "DatDaten_be.mdb"))
         w = New DialogWatcher(Function(frm, t) DialogResult.No)
+    End Sub
+
+    ''' <summary>The tool's start: frmKomp shown, with DB-Wartung running in it.</summary>
+    Private Sub Starten()
         f = New frmKomp()
         f.Show()
         Pump()
@@ -62,6 +71,7 @@ Public Class FrmKompTests
 
     <Fact>
     Public Sub Start_ZeigtVersion_PrueftDBEngine_ZeigtWartung()
+        Starten()
         Assert.Equal("Version (" & GetType(frmKomp).Assembly.GetName().Version.ToString() & ")", f.lblInfo.Text)
         Dim sEngine = Registry.GetValue("HKEY_LOCAL_MACHINE\Software\Classes\DAO.DBEngine.120", "", Nothing)
         Assert.Equal(String.IsNullOrEmpty(sEngine), w.AllText.Contains("DBEngine120 ist nicht installiert"))
@@ -71,22 +81,29 @@ Public Class FrmKompTests
 
     <Fact>
     Public Sub Wartung_KomprimiertDatenbanken_SchreibtWartDate()
-        Dim sDaten = Path.Combine(Ordner, "Datenbanken")
-        Sql(Path.Combine(sDaten, "DatDaten_be.mdb"), "UPDATE tblOptionen SET WartDate = NULL")
-        File.Delete(Path.Combine(sDaten, "Backup", "Compare", "DatDaten_be" & Format(Now, "ddMMyyyy") & ".mdb"))
+        Dim sUmsatz = Path.Combine(Daten, "DatUmsatz_be.mdb")
+        Dim sSicherung = Path.Combine(Daten, "Backup", "Compare", "DatUmsatz_be" & Format(Now, "ddMMyyyy") & ".mdb")
+        Starten()
+        Sql(Path.Combine(Daten, "DatDaten_be.mdb"), "UPDATE tblOptionen SET WartDate = NULL")
+        File.Delete(sSicherung)
+        ' free pages that only a compaction gives back
+        Sql(sUmsatz, "CREATE TABLE tmpLuecke AS SELECT randomblob(200000) AS b") : Sql(sUmsatz, "DROP TABLE tmpLuecke")
+        Dim lVorher = New FileInfo(sUmsatz).Length
 
         f.btnWartung.PerformClick()
         Pump()
 
-        Assert.Equal(Today, Date.FromOADate(CDbl(Sql(Path.Combine(sDaten, "DatDaten_be.mdb"), "SELECT WartDate FROM tblOptionen"))))
-        Assert.True(File.Exists(Path.Combine(sDaten, "Backup", "Compare", "DatDaten_be" & Format(Now, "ddMMyyyy") & ".mdb")))
-        Assert.False(File.Exists(Path.Combine(sDaten, "CompareLock.txt")))
+        Assert.True(New FileInfo(sUmsatz).Length < lVorher - 100000)
+        Assert.True(File.Exists(sSicherung))
+        Assert.Equal(Today.ToOADate(), CDbl(Sql(Path.Combine(Daten, "DatDaten_be.mdb"), "SELECT CAST(WartDate AS REAL) FROM tblOptionen")))
+        Assert.False(File.Exists(Path.Combine(Daten, "CompareLock.txt")))
     End Sub
 
     <Fact>
     Public Sub ExportTresor_EineCsvJeTabelle_ZeilenWieInDerDatenbank()
         Sql(Tresor, "DELETE FROM tblUmsatz")
         Sql(Tresor, "INSERT INTO tblUmsatz (Umsatz_ID, Bon_ReNr, Rechnungsdatum) VALUES ('U1', '58-25-1', ?), ('U2', 'mit; Semikolon', ?)", #3/10/2025#, #3/11/2025#)
+        Starten()
         f.btnExport.PerformClick()
         Dim ctl = DirectCast(f.pMaster.Controls(0), uctl_tableexport)
 
@@ -123,13 +140,14 @@ Public Class FrmKompTests
             #2/28/2025 11:00:00 PM#, #3/1/2025#, #3/31/2025 6:30:00 PM#, #4/1/2025#)
         Sql(Tresor, "INSERT INTO tblUmsatz_Detail (U_ID, Artikelbezeichnung) VALUES ('U0', 'a'), ('U1', 'b'), ('U1', 'c'), ('U2', 'd'), ('U3', 'e')")
         Sql(Tresor, "INSERT INTO tblTageabschluss (TID, Tagesdatum) VALUES ('T0', ?), ('T1', ?), ('T2', ?)", #2/28/2025#, #3/31/2025#, #4/1/2025#)
+        Starten()
         f.btnExportPruef.PerformClick()
         Dim ctl = DirectCast(f.pMaster.Controls(0), Uctl_exportpruef)
 
         ctl.PruefExport(#3/1/2025#, #3/31/2025#, Ziel)
 
         Assert.Equal({"U1", "U2"}, Zeilen("Belege_20250301-20250331.csv").Skip(1).Select(Function(s) s.Split(";"c)(0)))
-        Assert.Equal({"U1;b", "U1;c", "U2;d"}, Zeilen("Belegpositionen_20250301-20250331.csv").Skip(1).Select(Function(s) String.Join(";", s.Split(";"c).Take(3)).Replace(";;", ";")))
+        Assert.Equal({"U1;b", "U1;c", "U2;d"}, Zeilen("Belegpositionen_20250301-20250331.csv").Skip(1).Select(Function(s) s.Split(";"c)(0) & ";" & s.Split(";"c)(2)))
         Assert.Equal(2, Zeilen("Tagesabschluesse_20250301-20250331.csv").Length)
         Assert.Contains("T1", Zeilen("Tagesabschluesse_20250301-20250331.csv")(1))
         Assert.Contains("2 Belege (3 Positionen) und 1 Tagesabschlüsse", ctl.lblStatus.Text)
@@ -146,6 +164,7 @@ Public Class FrmKompTests
     Public Sub Fernwartung_StartetFastClient_ToolEndet_OhneFastClientNichts()
         Dim sExe = Path.Combine(Ordner, "FastClient.exe"), sLog = Path.Combine(Ordner, "FastClient.log")
         File.Delete(sLog)
+        Starten()
         File.Move(sExe, sExe & ".weg")
         Try
             f.BtnOnlineSupport.PerformClick()
@@ -155,6 +174,7 @@ Public Class FrmKompTests
         End Try
 
         f.BtnOnlineSupport.PerformClick()
+        Pump()
 
         Assert.True(f.IsDisposed)
         Dim t = Now.AddSeconds(20)
@@ -163,8 +183,9 @@ Public Class FrmKompTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If Not f.IsDisposed Then f.Close()
+        If f IsNot Nothing AndAlso Not f.IsDisposed Then f.Close()
         w.Dispose()
         Directory.Delete(Ziel, True)
+        If sBackendAlt IsNot Nothing Then Registry.SetValue(CashProKey, "BackendDBPath", sBackendAlt)
     End Sub
 End Class

@@ -8,7 +8,7 @@ Imports FenlaVex
 Public Class BonPrinterTests
 
     Private ReadOnly dir As String = Path.Combine(Path.GetTempPath(), "FenlaVexBon_" & Guid.NewGuid().ToString("N"))
-    Private Const Bon As String = "Summe EUR 2,50 €" & vbCrLf
+    Private Const Bon As String = "Summe EUR 2,50 ä" & vbCrLf
     Private Shared ReadOnly Esc As String = Chr(27)
 
     Private Function Print(mode As Byte, Optional qr As String = "") As String
@@ -37,7 +37,7 @@ Public Class BonPrinterTests
         Dim width = AscW(bands(0)(0)) + 256 * AscW(bands(0)(1))
         Assert.True(width >= 84)
         Assert.All(bands.Take(bands.Count - 1), Sub(b) Assert.Equal(2 + 3 * width + 1, b.Length))
-        Assert.Contains(ChrW(255), bands(1))   ' black modules
+        Assert.Contains(CStr(ChrW(255)), bands(1))   ' black modules
     End Sub
 
     <Fact>

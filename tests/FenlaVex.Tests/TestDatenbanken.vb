@@ -16,16 +16,41 @@ Public Module TestDatenbanken
     ''' script named by skript, replacing any file there.</summary>
     Public Sub Anlegen(dbPath As String, Optional skript As String = Nothing)
         If File.Exists(dbPath) Then File.Delete(dbPath)
+        Ausfuehren(dbPath, File.ReadAllText(Path.Combine(Skripte, If(skript, Path.GetFileName(dbPath)) & ".sql")))
+    End Sub
+
+    ' Runs SQLite statements on a database file with sqlite3 (to set up the state a test needs).
+    Public Sub Ausfuehren(dbPath As String, sql As String)
         Dim psi As New Diagnostics.ProcessStartInfo("sqlite3", "-bail """ & dbPath & """") With {
             .UseShellExecute = False, .RedirectStandardInput = True, .RedirectStandardError = True,
             .WorkingDirectory = Skripte}
         Using p = Diagnostics.Process.Start(psi)
-            p.StandardInput.Write(File.ReadAllText(Path.Combine(Skripte, If(skript, Path.GetFileName(dbPath)) & ".sql")))
+            Dim bytes = New Text.UTF8Encoding(False).GetBytes(sql & ";" & vbLf)
+            p.StandardInput.BaseStream.Write(bytes, 0, bytes.Length)
             p.StandardInput.Close()
             Dim err = p.StandardError.ReadToEnd()
             p.WaitForExit()
             If p.ExitCode <> 0 Then Throw New InvalidOperationException("sqlite3: " & err)
         End Using
     End Sub
+
+    ''' <summary>The rows of a query as "a|b;c|d" (dates as yyyy-MM-dd HH:mm:ss, numbers invariant, Null empty).</summary>
+    Public Function Abfrage(dbPath As String, sql As String) As String
+        Using c As New System.Data.OleDb.OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & dbPath)
+            c.Open()
+            Dim zeilen As New List(Of String)
+            Using r = New System.Data.OleDb.OleDbCommand(sql, c).ExecuteReader()
+                While r.Read()
+                    Dim werte As New List(Of String)
+                    For i = 0 To r.FieldCount - 1
+                        Dim v = r.GetValue(i)
+                        werte.Add(If(IsDBNull(v), "", If(TypeOf v Is Date, CDate(v).ToString("yyyy-MM-dd HH:mm:ss"), Convert.ToString(v, Globalization.CultureInfo.InvariantCulture))))
+                    Next
+                    zeilen.Add(String.Join("|", werte))
+                End While
+            End Using
+            Return String.Join(";", zeilen)
+        End Using
+    End Function
 
 End Module
