@@ -60,12 +60,12 @@ Module LogUpdateJobs
         Dim backend = Path.Combine(dbDir, "DatUmsatz_Tresor.accdb")
 
         upd.ColUpdate_New()
-        upd.UmsatzID = "U-Beispiel" : upd.UserID = 4 : upd.ColUpdate_Fill("1")
+        upd.UmsatzID = "U-1" : upd.UserID = 4 : upd.ColUpdate_Fill("1")
         upd.PCIndex = "PC1" : upd.KassenID = "K1" : upd.ColKassenID_Fill("1")
         upd.TaxTresorID = 1 : upd.ColTaxCheck_Fill("1")
         Console.WriteLine($"Warteschlangen: colUpdate {upd.colUpdate.Count}, colKassenID {upd.colKassenID.Count}, colTaxCheck {upd.colTaxCheck.Count}")
         upd.Update_UserIDKorrektur(backend)
-        Console.WriteLine("Update_UserIDKorrektur: ausgeführt")
+        Console.WriteLine("Update_UserIDKorrektur(U-1 -> UserID 4): ausgeführt")
 
         Console.WriteLine("CopyDBTable(DatDaten_be.tblTagesabschluss -> DatLog.tblTagesabschluss_Kopie) = " &
                           upd.CopyDBTable(Path.Combine(dbDir, "DatDaten_be.mdb"), "tblTagesabschluss", Path.Combine(dbDir, "DatLog.accdb"), "tblTagesabschluss_Kopie"))

@@ -15,6 +15,7 @@ Module Program
         TseJobs.Run(baseDir)
         PrinterJobs.Run(baseDir)
         DbJobs.Run(baseDir)
+        LogUpdateJobs.Run(baseDir)
     End Sub
 
 End Module

@@ -465,7 +465,7 @@ Public Class TresorDB_Update
 
             myCmd.CommandText = "ALTER TABLE tblTageabschluss ADD COLUMN Verified Text(150)"
             myCmd.ExecuteNonQuery()
-            myCmd.CommandText = "ALTER TABLE tblTageabschluss ADD COLUMN ErstellArt Byte)"
+            myCmd.CommandText = "ALTER TABLE tblTageabschluss ADD COLUMN ErstellArt Byte"
             myCmd.ExecuteNonQuery()
 
             myConn.Close()

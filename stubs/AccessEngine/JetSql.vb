@@ -54,19 +54,26 @@ Namespace Global.System.Data.OleDb
             Pair("#date# literals", AddressOf DateLiterals),
             Pair("Placeholders by position", AddressOf Placeholders),
             Pair("True/False", AddressOf TrueFalse),
+            Pair("Text compared ignoring case", AddressOf TextCompareNoCase),
+            Pair("Format patterns as VBA reads them", AddressOf FormatPatterns),
             Pair("& concatenation", AddressOf Concatenation),
             Pair("VBA functions", AddressOf VbaFunctions),
+            Pair("Dates joined into text", AddressOf DateConcatenation),
             Pair("@@IDENTITY", AddressOf Identity),
             Pair("DELETE * / DELETE t.*", AddressOf DeleteStar),
             Pair("TOP n", AddressOf TopN),
             Pair("UPDATE t SET t.c", AddressOf UpdateQualifiedSet),
             Pair("Cross-database [path].table", AddressOf PathTable),
             Pair("IN 'path'", AddressOf InPath),
+            Pair("INSERT INTO t (columns) IN 'path'", AddressOf InsertInPath),
+            Pair("UPDATE over joined tables", AddressOf UpdateJoin),
+            Pair("SELECT ... INTO with the source types", AddressOf SelectIntoTyped),
             Pair("SELECT ... INTO", AddressOf SelectInto),
             Pair("CREATE INDEX names per table", AddressOf IndexNames),
             Pair("DDL types", AddressOf DdlTypes),
             Pair("ADD without COLUMN", AddressOf AddColumn),
-            Pair("ADD CONSTRAINT (rebuild)", AddressOf AddConstraint)
+            Pair("ADD CONSTRAINT (rebuild)", AddressOf AddConstraint),
+            Pair("ALTER COLUMN (rebuild)", AddressOf AlterColumn)
         }
 
         Private Function Pair(name As String, f As RewriteStep) As KeyValuePair(Of String, RewriteStep)

@@ -55,9 +55,9 @@ Public Class CashProLauf
         End Using
     End Function
 
-    ''' <summary>A date column's value as the Access stand-in keeps it (a day number).</summary>
-    Public Function Datum(sDatei As String, sSql As String) As Date
-        Dim v = Sql(sDatei, sSql)
+    ''' <summary>A date column of tblOptionen as the Access stand-in keeps it (a day number).</summary>
+    Public Function Datum(sSpalte As String) As Date
+        Dim v = Sql(BackendDB, "SELECT CAST(" & sSpalte & " AS REAL) FROM tblOptionen")
         Return If(IsDBNull(v), Date.MinValue, Date.FromOADate(CDbl(v)))
     End Function
 

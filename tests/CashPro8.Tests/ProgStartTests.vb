@@ -64,7 +64,7 @@ Public Class ProgStartTests
             File.WriteAllText(sCompare & "DatDaten_be01112026.mdb", "alt")
             File.SetLastWriteTime(sCompare & "DatDaten_be01112026.mdb", Heute.AddDays(-12))
             lauf.Starten()
-            Assert.True(lauf.Warten(Function() lauf.Datum(lauf.BackendDB, "SELECT WartDate FROM tblOptionen") = Heute))
+            Assert.True(lauf.Warten(Function() lauf.Datum("WartDate") = Heute))
             Dim sTag = Heute.ToString("ddMMyyyy")
             For Each sKopie In {"DatDaten_be", "DatUmsatz_be", "DatInventur_be"}
                 Assert.True(File.Exists(sCompare & sKopie & sTag & ".mdb"), sKopie)
@@ -92,7 +92,7 @@ Public Class ProgStartTests
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("Vollversion Aktivieren"))
             Assert.False(Directory.Exists(lauf.DB & "Backup"))
-            Assert.Equal(Heute.AddDays(-10), lauf.Datum(lauf.BackendDB, "SELECT WartDate FROM tblOptionen"))
+            Assert.Equal(Heute.AddDays(-10), lauf.Datum("WartDate"))
         End Using
     End Sub
 
@@ -105,7 +105,7 @@ Public Class ProgStartTests
             Directory.CreateDirectory(sSicherung)
             lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
             lauf.Starten()
-            Assert.True(lauf.Warten(Function() lauf.Datum(lauf.BackendDB, "SELECT BackupDate FROM tblOptionen") = Heute))
+            Assert.True(lauf.Warten(Function() lauf.Datum("BackupDate") = Heute))
             Using zip = ZipFile.Read(sSicherung & "/Sicherung_" & Heute.ToString("dd") & ".zip")
                 Assert.Equal({"DatDaten_be.mdb", "DatInventur_be.mdb", "DatLog.accdb", "DatUmsatz_Archiv.accdb", "DatUmsatz_be.mdb", "DatUmsatz_Tresor.accdb"},
                              zip.EntryFileNames.OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
@@ -125,7 +125,7 @@ Public Class ProgStartTests
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("fehlt", File.ReadAllText(lauf.Ordner & "Errorlog.txt"))
-            lauf.Klicken("Schließen")
+            lauf.Bestaetigen("CashPro - Fehlermeldung")
             Assert.Null(lauf.Fenster("CashPro - Fehlermeldung", 3))
         End Using
     End Sub
@@ -141,7 +141,7 @@ Public Class ProgStartTests
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("Snix_Connect", File.ReadAllText(lauf.Ordner & "Errorlog.txt"))
             lauf.Klicken("Abbrechen")
-            Assert.True(lauf.Warten(Function() lauf.Datum(lauf.BackendDB, "SELECT Update_Date FROM tblOptionen") = Heute.AddDays(-22)))
+            Assert.True(lauf.Warten(Function() lauf.Datum("Update_Date") = Heute.AddDays(-22)))
         End Using
     End Sub
 

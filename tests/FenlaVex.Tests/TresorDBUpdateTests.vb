@@ -143,7 +143,7 @@ Public Class TresorDBUpdateTests
         Db(L) : Db(B)
         Assert.True(upd.Tresor_Update2016(P(B)))
         Assert.Equal("2019-05-02 00:00:00|A-1|7", Q(L, "SELECT AenderungsDate, Bezeichner, DTSID FROM tblDtsProtokoll"))
-        Assert.Equal(36, Cols(B, "tblTageabschluss").Length)
+        Assert.Equal(35, Cols(B, "tblTageabschluss").Length)
         Db(B, "INSERT INTO tblTageabschluss (PCID) VALUES ('PC1')")
         Assert.Equal("0|0|", Q(B, "SELECT TANr, KBestandAlt, TID FROM tblTageabschluss"))
     End Sub

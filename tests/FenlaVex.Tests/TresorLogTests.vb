@@ -75,7 +75,8 @@ Public Class TresorLogTests
         ZweiTSEEintraege()
         Assert.Equal(1, log.GetTSELogDaten(db, #3/2/2026#, #3/2/2026#))
         log.ColLogRead(1)
-        Assert.Equal({"SN-1", "Anna"}, {log.TSESerialNo, log.LogUserName})
+        Assert.Equal({"Kasse", "Anna"}, {log.ProgFunktion, log.LogUserName})
+        Assert.Equal(#3/2/2026 10:00:05#, log.LogTime)
         Assert.Equal({11, 3, 2}, {log.TSETransactNo, log.TSEID, CInt(log.TransaktionsTypID)})
     End Sub
 
