@@ -41,7 +41,7 @@ Module LogUpdateJobs
             log.ColLogDaten_Anlegen()
             Dim n = log.ColLogDaten_Fill(typ, Today, Today)
             log.ColLogRead(n)
-            Console.WriteLine($"ColLogDaten_Fill({typ}) {tabellen(typ)} = {n}; letzter: {log.LogUserName} / {log.LogInfo} / {log.OutTime:dd.MM.yyyy HH:mm}")
+            Console.WriteLine($"ColLogDaten_Fill({typ}) {tabellen(typ)} = {n}; letzter: {log.LogUserName} / {log.LogInfo} / {If(typ >= 5, log.OutTime, log.LogTime):dd.MM.yyyy HH:mm}")
         Next
         log.ColLogDaten_Anlegen()
         Console.WriteLine("GetTSELogDaten = " & log.GetTSELogDaten(datLog, Today, Today))
@@ -73,6 +73,7 @@ Module LogUpdateJobs
         Console.WriteLine("Tresor_Update2024 = " & upd.Tresor_Update2024(backend))
         Console.WriteLine("Tresor_Update2031 = " & upd.Tresor_Update2031(backend))
         Console.WriteLine("Tresor_Update2035 = " & upd.Tresor_Update2035(backend, 1))
+        Console.WriteLine("Tresor_Update2034 = " & upd.Tresor_Update2034(backend, Path.Combine(dbDir, "DatTemp_be.mdb")))
     End Sub
 
 End Module

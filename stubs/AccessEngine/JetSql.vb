@@ -60,6 +60,7 @@ Namespace Global.System.Data.OleDb
             Pair("VBA functions", AddressOf VbaFunctions),
             Pair("Dates joined into text", AddressOf DateConcatenation),
             Pair("@@IDENTITY", AddressOf Identity),
+            Pair("DELETE with a field list", AddressOf DeleteFields),
             Pair("DELETE * / DELETE t.*", AddressOf DeleteStar),
             Pair("TOP n", AddressOf TopN),
             Pair("UPDATE t SET t.c", AddressOf UpdateQualifiedSet),
@@ -67,13 +68,16 @@ Namespace Global.System.Data.OleDb
             Pair("IN 'path'", AddressOf InPath),
             Pair("INSERT INTO t (columns) IN 'path'", AddressOf InsertInPath),
             Pair("UPDATE over joined tables", AddressOf UpdateJoin),
+            Pair("INSERT INTO t SELECT by column name", AddressOf InsertByName),
             Pair("SELECT ... INTO with the source types", AddressOf SelectIntoTyped),
             Pair("SELECT ... INTO", AddressOf SelectInto),
             Pair("CREATE INDEX names per table", AddressOf IndexNames),
             Pair("DDL types", AddressOf DdlTypes),
             Pair("ADD without COLUMN", AddressOf AddColumn),
             Pair("ADD CONSTRAINT (rebuild)", AddressOf AddConstraint),
-            Pair("ALTER COLUMN (rebuild)", AddressOf AlterColumn)
+            Pair("ALTER COLUMN (rebuild)", AddressOf AlterColumn),
+            Pair("DROP CONSTRAINT", AddressOf DropConstraint),
+            Pair("ADD COLUMN with a key (rebuild)", AddressOf AddKeyColumn)
         }
 
         Private Function Pair(name As String, f As RewriteStep) As KeyValuePair(Of String, RewriteStep)

@@ -2,7 +2,8 @@
 ' steps (listed in JetSql.Steps) for multi-table UPDATE, ALTER COLUMN, SELECT ... INTO with the source
 ' column types, INSERT ... IN 'path' after a column list, VBA Format patterns, text comparisons
 ' that ignore case, and dates joined into text with &.
-Imports System.Globalization
+Imports System.Collections.Generic
+Imports System.Linq
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
@@ -86,19 +87,81 @@ Namespace Global.System.Data.OleDb
             Return "SELECT 0"
         End Function
 
+        ''' <summary>ALTER TABLE t DROP CONSTRAINT n: an index n is dropped; otherwise the table is rebuilt
+        ''' without the constraint n (PrimaryKey: without its primary key).</summary>
+        Public Function DropConstraint(s As String, st As JetStatement) As String
+            Dim m = Regex.Match(s, "^\s*ALTER\s+TABLE\s+(" & JetSql.NameTok & ")\s+DROP\s+CONSTRAINT\s+(" & JetSql.NameTok & ")\s*;?\s*$", Opt)
+            If Not m.Success Then Return s
+            Dim table = st.Name(m.Groups(1).Value), name = st.Name(m.Groups(2).Value)
+            st.Custom = Sub(c)
+                            Using cmd As New SqliteCommand("SELECT count(*) FROM sqlite_master WHERE type = 'index' AND name = @n", c)
+                                cmd.Parameters.AddWithValue("@n", table & "_" & name)
+                                If CLng(cmd.ExecuteScalar()) > 0 Then JetSchema.Exec(c, "DROP INDEX [" & table & "_" & name & "]") : Return
+                            End Using
+                            Dim named = ",\s*CONSTRAINT\s+[\[""]?" & Regex.Escape(name) & "[\]""]?\s+(?:[^,()]|\([^)]*\))*"
+                            JetSchema.RebuildTable(c, table, Function(create)
+                                                                 If Regex.IsMatch(create, named, RegexOptions.IgnoreCase) Then Return Regex.Replace(create, named, "", RegexOptions.IgnoreCase)
+                                                                 Return Regex.Replace(create, "\s+PRIMARY\s+KEY(\s+AUTOINCREMENT)?(?=\s*[,)])|,\s*PRIMARY\s+KEY\s*\([^)]*\)", "", RegexOptions.IgnoreCase)
+                                                             End Function)
+                        End Sub
+            Return "SELECT 0"
+        End Function
+
+        ''' <summary>ALTER TABLE t ADD COLUMN c ... PRIMARY KEY: SQLite cannot add a key column, so the table
+        ''' is rebuilt with it; an AutoNumber numbers the rows kept.</summary>
+        Public Function AddKeyColumn(s As String, st As JetStatement) As String
+            Dim m = Regex.Match(s, "^\s*ALTER\s+TABLE\s+(" & JetSql.NameTok & ")\s+ADD\s+COLUMN\s+(.*\bPRIMARY\s+KEY\b.*?)\s*;?\s*$", Opt)
+            If Not m.Success Then Return s
+            Dim table = st.Name(m.Groups(1).Value)
+            Dim def = Regex.Replace(st.Plain(m.Groups(2).Value), "CONSTRAINT\s+\S+\s+(?=PRIMARY)", "", RegexOptions.IgnoreCase)
+            st.Custom = Sub(c) JetSchema.RebuildTable(c, table, Function(create) create.Substring(0, create.LastIndexOf(")"c)) & ", " & def & ")")
+            Return "SELECT 0"
+        End Function
+
+        ''' <summary>Names and declared types of a query's columns. The query is run once first, so that a table
+        ''' another connection changed is read anew.</summary>
+        Private Function ResultColumns(sql As String, c As SqliteConnection) As List(Of KeyValuePair(Of String, String))
+            JetSchema.Exec(c, "SELECT 0 FROM (" & sql & ") LIMIT 0")
+            Dim l As New List(Of KeyValuePair(Of String, String))
+            Using cmd As New SqliteCommand(sql, c), r = cmd.ExecuteReader(CommandBehavior.SchemaOnly)
+                For i = 0 To r.FieldCount - 1
+                    l.Add(New KeyValuePair(Of String, String)(r.GetName(i), If(r.GetDataTypeName(i), "")))
+                Next
+            End Using
+            Return l
+        End Function
+
+        ''' <summary>DELETE with a field list: Access deletes whole rows, over joined tables those of the
+        ''' table named with .* in the list.</summary>
+        Public Function DeleteFields(s As String, st As JetStatement) As String
+            Dim m = Regex.Match(s, "^\s*DELETE\s+(.+?)\s+FROM\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", Opt)
+            If Not m.Success OrElse Regex.IsMatch(m.Groups(1).Value, "^(" & JetSql.NameTok & "\.)?\*$") AndAlso Not m.Groups(2).Value.ToUpperInvariant().Contains("JOIN") Then Return s
+            Dim where = If(m.Groups(3).Success, " WHERE " & m.Groups(3).Value, "")
+            If Not m.Groups(2).Value.ToUpperInvariant().Contains("JOIN") Then Return "DELETE FROM " & m.Groups(2).Value & where
+            Dim t = Regex.Match(m.Groups(1).Value, "(" & JetSql.NameTok & ")\.\*\s*$").Groups(1).Value
+            Dim r = Regex.Match(m.Groups(2).Value, "(\S+)\s+(?:AS\s+)?" & Regex.Escape(t) & "\b(?!\.)", RegexOptions.IgnoreCase)
+            Dim table = If(r.Success AndAlso Not Regex.IsMatch(r.Groups(1).Value, "^(JOIN|FROM|\()$", RegexOptions.IgnoreCase), r.Groups(1).Value.TrimStart("("c), t)
+            Return "DELETE FROM " & table & " WHERE rowid IN (SELECT " & t & ".rowid FROM " & m.Groups(2).Value & where & ")"
+        End Function
+
+        ''' <summary>INSERT INTO t SELECT ... without a column list: Access fills the columns of the same names.</summary>
+        Public Function InsertByName(s As String, st As JetStatement) As String
+            Dim m = Regex.Match(s, "^\s*INSERT\s+INTO\s+(\S+)\s+(SELECT\s.*?)\s*;?\s*$", Opt)
+            If Not m.Success Then Return s
+            Dim cols = ResultColumns(st.Plain(m.Groups(2).Value), st.Owner.Sqlite).Select(Function(x) "[" & x.Key & "]")
+            Return "INSERT INTO " & m.Groups(1).Value & " (" & String.Join(", ", cols) & ") " & m.Groups(2).Value
+        End Function
+
         ''' <summary>SELECT ... INTO t: Access gives t the types of the source columns (SQLite's CREATE TABLE AS
         ''' does not), and reports the rows copied.</summary>
         Public Function SelectIntoTyped(s As String, st As JetStatement) As String
             Dim m = Regex.Match(s, "^\s*SELECT\s+(.*?)\s+INTO\s+(\S+)\s+FROM\s(.*?)\s*;?\s*$", Opt)
             If Not m.Success Then Return s
             Dim sel = "SELECT " & m.Groups(1).Value & " FROM " & m.Groups(3).Value
-            Dim cols As New List(Of String)
-            Using cmd As New SqliteCommand(st.Plain(sel), st.Owner.Sqlite), r = cmd.ExecuteReader(CommandBehavior.SchemaOnly)
-                For i = 0 To r.FieldCount - 1
-                    cols.Add("[" & r.GetName(i) & "] " & If(r.GetDataTypeName(i), ""))
-                Next
-            End Using
-            Return "CREATE TABLE " & m.Groups(2).Value & " (" & String.Join(", ", cols) & "); INSERT INTO " & m.Groups(2).Value & " " & sel
+            Dim cols = ResultColumns(st.Plain(sel), st.Owner.Sqlite).Select(Function(x) "[" & x.Key & "] " & x.Value)
+            ' The table is made here, so that the statement run reports just the rows copied.
+            JetSchema.Exec(st.Owner.Sqlite, "CREATE TABLE " & st.Plain(m.Groups(2).Value) & " (" & String.Join(", ", cols) & ")")
+            Return "INSERT INTO " & m.Groups(2).Value & " " & sel
         End Function
 
         ''' <summary>INSERT INTO t (columns) IN 'path' SELECT ...: t in the other database file.</summary>

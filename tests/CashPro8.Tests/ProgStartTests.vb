@@ -107,7 +107,7 @@ Public Class ProgStartTests
             lauf.Starten()
             Assert.True(lauf.Warten(Function() lauf.Datum("BackupDate") = Heute))
             Using zip = ZipFile.Read(sSicherung & "/Sicherung_" & Heute.ToString("dd") & ".zip")
-                Assert.Equal({"DatDaten_be.mdb", "DatInventur_be.mdb", "DatLog.accdb", "DatUmsatz_Archiv.accdb", "DatUmsatz_be.mdb", "DatUmsatz_Tresor.accdb"},
+                Assert.Equal({"DatDaten_be.mdb", "DatInventur_be.mdb", "DatLog.accdb", "DatUmsatz_Archiv.accdb", "DatUmsatz_Tresor.accdb", "DatUmsatz_be.mdb"},
                              zip.EntryFileNames.OrderBy(Function(n) n, StringComparer.Ordinal).ToArray())
                 Dim eintrag = zip("DatDaten_be.mdb")
                 Assert.Equal(EncryptionAlgorithm.WinZipAes256, eintrag.Encryption)
@@ -125,7 +125,7 @@ Public Class ProgStartTests
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("fehlt", File.ReadAllText(lauf.Ordner & "Errorlog.txt"))
-            lauf.Bestaetigen("CashPro - Fehlermeldung")
+            lauf.Klicken("Schlie.*en") ' Schließen (the ß does not pass xdotool's command line)
             Assert.Null(lauf.Fenster("CashPro - Fehlermeldung", 3))
         End Using
     End Sub

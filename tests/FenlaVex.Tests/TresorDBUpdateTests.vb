@@ -261,6 +261,74 @@ Public Class TresorDBUpdateTests
         Assert.Equal("PC1|1|K-1;PC2|5|", Q(B, "SELECT PCID, UserID, KassenID FROM tblTageabschluss ORDER BY PCID"))
     End Sub
 
+    ' Columns as "a Text(50), b Text(50), ..." for the names given.
+    Private Shared Function Def(names As String) As String
+        Return String.Join(", ", names.Split(" "c).Select(Function(n) n & " Text(50)"))
+    End Function
+
+    ' The sales tables before Tresor_Update2033 (backend) and in DatUmsatz_be.mdb, with the columns it copies.
+    Private Shared ReadOnly UmsatzSp As String = "Umsatz_ID Text(50), Rechnungsdatum Date, Umsatzzeit Date, KassenID Text(50), DemoDaten YesNo, " &
+        Def("Kunden_ID PCID Storno FaelligDatum A4 UserID ReJahr MwSt_Kennung UmsatzSignatur UmBruttoVollMwSt UmBruttoRedMwSt UmNettoVollMwSt UmNettoRedMwSt UmsatzNullMwSt UmsatzArt SignArt")
+    Private Shared ReadOnly DetailSp As String = "U_ID Text(50), GesamtBrutto Currency, " & Def("Artikelbezeichnung Menge EPBrutto Artikel_ID GesamtNetto Sonderpreis Sonderposten Warengruppe Sonderpreis_Diff Memo_Text " &
+        "Zahlungsart Einheit Lieferschein_Nr UZA KontoNr Gegenkonto Rabatt_Satz Info_Zusatz AGroesse AZusatz EK BestellNr Erlaeuterungen ID_DetailGuid EPNetto VMPAddOn VMPArtikel DatevBuSchluessel DatevKostStell1 AutoRoundBu Retour")
+    Private Shared ReadOnly ReDetailSp As String = Def("U_ID ReAdresse AufbewahrHinweis KdnUIDNummer Skonto Skonto_Tage_A Skonto_Tage_B Zahlungsinfo KdnInfoText BetragErhalten EKRechnung KdnNr VATReversed LiefDatum Projektnummer Bestelltdurch")
+
+    <Fact>
+    Public Sub Update2033_UebernimmtFehlendeUmsaetzeUndNummeriertNachDatum()
+        Db(B, "CREATE TABLE tblUmsatz (" & UmsatzSp & ", Bon_ReNr Text(30), BruttoNetto Byte, SaveTime Date, DBSaveErr YesNo, LfdID Long, UmZaehlerSignatur Text(50), Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY);" &
+              "CREATE UNIQUE INDEX Umsatz_ID ON tblUmsatz (Umsatz_ID); CREATE UNIQUE INDEX LfdID ON tblUmsatz (LfdID);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, KassenID, SaveTime, LfdID) VALUES ('S2', #2020-01-02#, 'K1', #2020-01-02#, 1);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, LfdID) VALUES ('S1', #2020-01-01#, 2);" &
+              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", ArtikelNr Text(50), MwSt_ID Integer, RabattBetrag Currency, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY," &
+              " CONSTRAINT RS_tblUmsatztblUmsatz_Detail FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE); CREATE UNIQUE INDEX LfdDtsNr ON tblUmsatz_Detail (Tresor_LfdDtsNr);" &
+              "INSERT INTO tblUmsatz_Detail (U_ID, ArtikelNr) VALUES ('S2', 'A'); INSERT INTO tblUmsatz_Detail (U_ID, ArtikelNr) VALUES ('S2', 'B');" &
+              "CREATE TABLE tblUmsatz_ReDetails (" & ReDetailSp & "); INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S2');" &
+              "CREATE TABLE tblBelegNr (UmsatzID Text(50)); INSERT INTO tblBelegNr VALUES ('S2'); INSERT INTO tblBelegNr VALUES ('X9'); INSERT INTO tblBelegNr VALUES ('Belegt ab 1');" &
+              "CREATE TABLE tblTageabschluss (TAIndex Counter CONSTRAINT PrimaryKey PRIMARY KEY)")
+        Db(U, "CREATE TABLE tblUmsatz (" & UmsatzSp & ", RechnungsNr Text(30), ReStatus Byte, TresorSaveTime Date);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum) VALUES ('S0', #2019-12-01#); INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum) VALUES ('S1', #2020-01-01#);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum) VALUES ('S2', #2020-01-02#); INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, RechnungsNr, KassenID) VALUES ('S3', #2020-01-05#, 'R-3', 'K1');" &
+              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", BarCode Text(50), MwSt_Satz Integer, Rabatt_DM Currency); INSERT INTO tblUmsatz_Detail (U_ID, BarCode) VALUES ('S3', 'C');" &
+              "CREATE TABLE tblUmsatz_ReDetails (" & ReDetailSp & "); INSERT INTO tblUmsatz_ReDetails (U_ID, KdnNr) VALUES ('S3', 'KD-5')")
+        Db("DatTemp_be.mdb")
+        Assert.True(upd.Tresor_Update2033(P(B), P("DatTemp_be.mdb")), w.AllText)
+        Assert.Equal("1|S1|;2|S2|;3|S3|R-3", Q(B, "SELECT Tresor_LfdDtsNr, Umsatz_ID, Bon_ReNr FROM tblUmsatz ORDER BY Tresor_LfdDtsNr"))
+        Assert.Equal("S2|A;S2|B;S3|C", Q(B, "SELECT U_ID, ArtikelNr FROM tblUmsatz_Detail ORDER BY Tresor_LfdDtsNr"))
+        Assert.Equal("1|S2|;2|S3|KD-5", Q(B, "SELECT LfdID, U_ID, KdnNr FROM tblUmsatz_ReDetails ORDER BY LfdID"))
+        Assert.Equal("Belegt ab 1;Fehler;S2", Q(B, "SELECT UmsatzID FROM tblBelegNr ORDER BY UmsatzID"))
+        Assert.Equal("S1||;S2|K1|2020-01-02 00:00:00;S3|K1|", Q(U, "SELECT Umsatz_ID, KassenID, TresorSaveTime FROM tblUmsatz WHERE Umsatz_ID > 'S0' ORDER BY Umsatz_ID"))
+        Assert.Contains("ProgVersion", Cols(B, "tblUmsatz"))
+        Assert.DoesNotContain("LfdID", Cols(B, "tblUmsatz"))
+        Assert.Empty(w.Texts)
+    End Sub
+
+    <Fact>
+    Public Sub Update2034_BautDetailsNeuAufUndEntferntUmsaetzeOhneKassenID()
+        Db(B, "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, Umsatzzeit Date, DemoDaten YesNo, KassenID Text(50), SaveTime Date, DBSaveErr YesNo, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY);" &
+              "CREATE UNIQUE INDEX Umsatz_ID ON tblUmsatz (Umsatz_ID);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('D1', #2020-01-01#, True, 'K1', #2020-01-01#);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, Umsatzzeit, DemoDaten, KassenID) VALUES ('S1', #2020-01-02#, #1899-12-30 10:15:00#, False, 'K1');" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S4', #2020-01-06#, False, 'K1', #2020-01-06#);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S2', #2020-01-03#, False, 'K1', #2020-01-03#);" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, SaveTime) VALUES ('S3', #2020-01-04#, False, #2020-01-04#);" &
+              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", ArtikelNr Text(50), MwSt_ID Integer, RabattBetrag Currency, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY," &
+              " CONSTRAINT RS_tblUmsatztblUmsatz_Detail FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);" &
+              String.Concat({"D1|1", "S1|10", "S2|20", "S3|7", "S4|9"}.Select(Function(x) "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('" & x.Replace("|", "', ") & ");")) &
+              "CREATE TABLE tblUmsatz_ReDetails (U_ID Text(50), LfdID Counter CONSTRAINT PrimaryKey PRIMARY KEY, CONSTRAINT RS FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);" &
+              "INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S4'); INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S2')")
+        Db(U, "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, KassenID Text(50), TresorSaveTime Date);" &
+              "INSERT INTO tblUmsatz VALUES ('S1', #2020-01-02#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S2', #2020-01-03#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S5', #2020-01-05#, Null, #2020-01-05#);" &
+              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", BarCode Text(50), MwSt_Satz Integer, Rabatt_DM Currency);" &
+              "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S1', 10); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 20); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 5)")
+        Db("DatTemp_be.mdb")
+        Assert.True(upd.Tresor_Update2034(P(B), P("DatTemp_be.mdb")), w.AllText)
+        Assert.Equal("1|D1;2|S1;3|S2;4|S4", Q(B, "SELECT Tresor_LfdDtsNr, Umsatz_ID FROM tblUmsatz ORDER BY Tresor_LfdDtsNr"))
+        Assert.Equal("D1|1;S1|10;S2|5;S2|20;S4|9", Q(B, "SELECT U_ID, GesamtBrutto FROM tblUmsatz_Detail ORDER BY U_ID, GesamtBrutto"))
+        Assert.Equal("1|S2;2|S4", Q(B, "SELECT LfdID, U_ID FROM tblUmsatz_ReDetails ORDER BY LfdID"))
+        Assert.Equal("S1|2020-01-02 10:15:02", Q(B, "SELECT Umsatz_ID, SaveTime FROM tblUmsatz WHERE Umsatz_ID = 'S1' OR DBSaveErr = True"))
+        Assert.Equal("S1|2020-01-02 10:15:02;S2|2020-01-03 00:00:00;S5|", Q(U, "SELECT Umsatz_ID, TresorSaveTime FROM tblUmsatz ORDER BY Umsatz_ID"))
+    End Sub
+
     <Fact>
     Public Sub Update2035_SetztUserIDNurImZeitfenster()
         Db(B, "CREATE TABLE tblTageabschluss (TID Text(25), Tagesdatum Date, UserID Integer); INSERT INTO tblTageabschluss VALUES ('a', #2019-01-01#, 0); INSERT INTO tblTageabschluss VALUES ('b', #2020-01-01#, 0);" &

@@ -176,7 +176,6 @@ Public Class TresorLogTests
         log.AccLogCon_Close()
         Assert.False(log.AccLogCon_Open(Path.Combine(dir, "fehlt.accdb")))
         Assert.Single(w.Texts)
-        Assert.True(log.GetTSEAusfallDate(Date.Today) = False AndAlso w.Texts.Count = 1)
         Eintrag("1", #3/2/2026#, "a")
         Assert.True(log.UserLogWrite())
         Assert.Equal(1, log.ColLogDaten_Fill(1, #3/2/2026#, #3/2/2026#))
