@@ -91,7 +91,6 @@ Namespace Global.System.Data.OleDb
             Catch ex As SqliteException
                 Throw New OleDbException(ex.Message, ex)
             End Try
-            If Environment.GetEnvironmentVariable("JETSQL_TRACE") = "1" Then Console.Error.WriteLine("JETSQL: " & st.Sql)
             Dim cmd As New SqliteCommand(st.Sql, c)
             For i = 0 To st.ParamColumns.Count - 1
                 If i >= oParameters.Count Then Throw New OleDbException("No value given for one or more required parameters.")

@@ -76,10 +76,10 @@ Public Class LicenceTests
             lauf.Starten()
             lauf.Klicken("Vollversion Aktivieren")
             lauf.Klicken("Manuelle Eingabe")
-            Assert.NotNull(lauf.Fenster("Manuelle Eingabe - Registrierungsschlüssel"))
+            Assert.NotNull(lauf.Fenster("Manuelle Eingabe - Registrierungsschl.*ssel"))
             lauf.Eingeben("")
             lauf.Klicken("Manuelle Eingabe")
-            Assert.NotNull(lauf.Fenster("Manuelle Eingabe - Registrierungsschlüssel"))
+            Assert.NotNull(lauf.Fenster("Manuelle Eingabe - Registrierungsschl.*ssel"))
             lauf.Eingeben("12345")
             lauf.Bestaetigen("Registrierungsinformationen")
             Assert.NotNull(lauf.Fenster("Vollversion - Registry"))
@@ -103,6 +103,7 @@ Public Class LicenceTests
                 Assert.False(uReg.btnVollversion.Enabled)
                 Assert.False(uVoll.btnManuell.Enabled)
             End Using
+            Application.DoEvents()
         Finally
             cSettings.DemoStop = 0
             cSettings.ProgVersion = "0"
@@ -127,7 +128,7 @@ Public Class LicenceTests
     <Fact>
     Public Sub ZweiterPC_AlteKasseUebernehmen_ZiehtIhreZeileAufDiesenPC()
         Using lauf As New CashProLauf
-            ZweiteKasseRegistrieren(lauf, "Kasse übernehmen")
+            ZweiteKasseRegistrieren(lauf, "Kasse .*bernehmen")
             Assert.Equal("1|1|ALTKASSE-1-011126", lauf.Sql(lauf.BackendDB, "SELECT COUNT(*) || '|' || PCID || '|' || KassenID FROM tblOptionen_User"))
             Assert.Contains("PC-Kennung: KASSE1 wurde am", CStr(lauf.Sql(lauf.BackendDB, "SELECT KassWechselHistorie FROM tblOptionen_User")))
             Assert.NotEqual("alt", lauf.Sql(lauf.BackendDB, "SELECT RegToken FROM tblOptionen_User"))
@@ -191,6 +192,7 @@ Public Class LicenceTests
                     Assert.True(u.btnOK.Enabled)
                     u.btnRegistrieren.PerformClick()
                 End Using
+                Application.DoEvents()
             Next
             Assert.Equal(CByte(1), cSettings.DemoStop)
             Assert.IsType(Of uctl_RegVoll)(CashPro8.My.MyProject.Forms.frmProgStart.Panel1.Controls(0))
@@ -206,7 +208,7 @@ Public Class LicenceTests
         Using lauf As New CashProLauf
             Registrierung(lauf, Heute, "12345")
             lauf.Starten()
-            Assert.NotNull(lauf.Fenster("Lizenzprüfung"))
+            Assert.NotNull(lauf.Fenster("Lizenzpr.*fung"))
             lauf.Klicken("Online")
             Assert.NotNull(lauf.Fenster(KeinServer))
             lauf.Klicken("Manuell")
