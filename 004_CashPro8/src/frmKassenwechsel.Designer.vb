@@ -56,7 +56,7 @@ Partial Class frmKassenwechsel
         Me.Label1.Name = "Label1"
         Me.Label1.Size = New System.Drawing.Size(460, 28)
         Me.Label1.TabIndex = 1
-        Me.Label1.Text = "Ersetzt dieser PC eine bisherige Kasse, wählen Sie diese aus. Sonst richten Sie eine neue Kasse ein."
+        Me.Label1.Text = "Bisherige Kasse wählen oder eine neue Kasse einrichten."
         '
         'Label
         '

@@ -18,13 +18,13 @@ Public Class LicenceTests
         conDatDaten.Close()
     End Sub
 
-    ''' <summary>Clicks a point of the start form given in its designer's 540 x 280 (the controls without text).</summary>
-    Private Shared Sub KlickenBei(lauf As CashProLauf, x As Integer, y As Integer)
-        Dim sId = lauf.Fenster("CashPro 8 - Programmstart")
-        Dim sGeo = Xdotool("getwindowgeometry --shell " & sId)
-        Dim w = CInt(sGeo.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(s) s.StartsWith("WIDTH=")).Substring(6))
-        Dim h = CInt(sGeo.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).First(Function(s) s.StartsWith("HEIGHT=")).Substring(7))
-        Xdotool("mousemove --window " & sId & " " & (x * w \ 540) & " " & (y * h \ 280) & " click 1")
+    ''' <summary>Clicks a point of a window given in its designer's size (for controls without text).</summary>
+    Private Shared Sub KlickenBei(lauf As CashProLauf, x As Integer, y As Integer, Optional sTitel As String = "CashPro 8 - Programmstart", Optional iBreite As Integer = 540, Optional iHoehe As Integer = 280)
+        Dim sId = lauf.Fenster(sTitel)
+        Dim sGeo = Xdotool("getwindowgeometry --shell " & sId).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim w = CInt(sGeo.First(Function(s) s.StartsWith("WIDTH=")).Substring(6))
+        Dim h = CInt(sGeo.First(Function(s) s.StartsWith("HEIGHT=")).Substring(7))
+        Xdotool("mousemove --window " & sId & " " & (x * w \ iBreite) & " " & (y * h \ iHoehe) & " click 1")
     End Sub
 
     Private Shared Function Xdotool(sArgs As String) As String
@@ -120,7 +120,7 @@ Public Class LicenceTests
         lauf.Klicken("Vollversion Aktivieren")
         lauf.Klicken("Online-Anmeldung")
         lauf.Bestaetigen("CashPro-Sicherheitsprogrammierung")
-        Xdotool("windowfocus " & lauf.Fenster("Kassenwechsel") & " key Down")
+        KlickenBei(lauf, 60, 108, "Kassenwechsel", 484, 311)
         lauf.Klicken(sKnopf)
         Assert.NotNull(lauf.Fenster("CashPro - Login"))
     End Sub

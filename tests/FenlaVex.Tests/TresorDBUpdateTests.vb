@@ -302,23 +302,25 @@ Public Class TresorDBUpdateTests
         Assert.Empty(w.Texts)
     End Sub
 
+    ' The sales tables Tresor_Update2034 works on, in the backend and in DatUmsatz_be.mdb.
+    Private Shared ReadOnly B2034 As String = "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, Umsatzzeit Date, DemoDaten YesNo, KassenID Text(50), SaveTime Date, DBSaveErr YesNo, " &
+        "Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY); CREATE UNIQUE INDEX Umsatz_ID ON tblUmsatz (Umsatz_ID);" &
+        "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", ArtikelNr Text(50), MwSt_ID Integer, RabattBetrag Currency, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY," &
+        " CONSTRAINT RS_tblUmsatztblUmsatz_Detail FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);"
+    Private Shared ReadOnly U2034 As String = "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, KassenID Text(50), TresorSaveTime Date);" &
+        "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", BarCode Text(50), MwSt_Satz Integer, Rabatt_DM Currency);"
+
     <Fact>
     Public Sub Update2034_BautDetailsNeuAufUndEntferntUmsaetzeOhneKassenID()
-        Db(B, "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, Umsatzzeit Date, DemoDaten YesNo, KassenID Text(50), SaveTime Date, DBSaveErr YesNo, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY);" &
-              "CREATE UNIQUE INDEX Umsatz_ID ON tblUmsatz (Umsatz_ID);" &
-              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('D1', #2020-01-01#, True, 'K1', #2020-01-01#);" &
+        Db(B, B2034 & "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('D1', #2020-01-01#, True, 'K1', #2020-01-01#);" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, Umsatzzeit, DemoDaten, KassenID) VALUES ('S1', #2020-01-02#, #1899-12-30 10:15:00#, False, 'K1');" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S4', #2020-01-06#, False, 'K1', #2020-01-06#);" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S2', #2020-01-03#, False, 'K1', #2020-01-03#);" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, SaveTime) VALUES ('S3', #2020-01-04#, False, #2020-01-04#);" &
-              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", ArtikelNr Text(50), MwSt_ID Integer, RabattBetrag Currency, Tresor_LfdDtsNr Counter CONSTRAINT PrimaryKey PRIMARY KEY," &
-              " CONSTRAINT RS_tblUmsatztblUmsatz_Detail FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);" &
               String.Concat({"D1|1", "S1|10", "S2|20", "S3|7", "S4|9"}.Select(Function(x) "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('" & x.Replace("|", "', ") & ");")) &
               "CREATE TABLE tblUmsatz_ReDetails (U_ID Text(50), LfdID Counter CONSTRAINT PrimaryKey PRIMARY KEY, CONSTRAINT RS FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);" &
               "INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S4'); INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S2')")
-        Db(U, "CREATE TABLE tblUmsatz (Umsatz_ID Text(50), Rechnungsdatum Date, KassenID Text(50), TresorSaveTime Date);" &
-              "INSERT INTO tblUmsatz VALUES ('S1', #2020-01-02#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S2', #2020-01-03#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S5', #2020-01-05#, Null, #2020-01-05#);" &
-              "CREATE TABLE tblUmsatz_Detail (" & DetailSp & ", BarCode Text(50), MwSt_Satz Integer, Rabatt_DM Currency);" &
+        Db(U, U2034 & "INSERT INTO tblUmsatz VALUES ('S1', #2020-01-02#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S2', #2020-01-03#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S5', #2020-01-05#, Null, #2020-01-05#);" &
               "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S1', 10); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 20); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 5)")
         Db("DatTemp_be.mdb")
         Assert.True(upd.Tresor_Update2034(P(B), P("DatTemp_be.mdb")), w.AllText)
@@ -327,6 +329,18 @@ Public Class TresorDBUpdateTests
         Assert.Equal("1|S2;2|S4", Q(B, "SELECT LfdID, U_ID FROM tblUmsatz_ReDetails ORDER BY LfdID"))
         Assert.Equal("S1|2020-01-02 10:15:02", Q(B, "SELECT Umsatz_ID, SaveTime FROM tblUmsatz WHERE Umsatz_ID = 'S1' OR DBSaveErr = True"))
         Assert.Equal("S1|2020-01-02 10:15:02;S2|2020-01-03 00:00:00;S5|", Q(U, "SELECT Umsatz_ID, TresorSaveTime FROM tblUmsatz ORDER BY Umsatz_ID"))
+    End Sub
+
+    <Fact>
+    Public Sub Update2034_BleibenDieSummenVerschiedenFalseOhneMeldung()
+        Db(B, B2034 & "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID) VALUES ('S1', #2020-01-02#, False, 'K1');" &
+              "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID) VALUES ('S2', #2020-01-03#, False, 'K1'); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 20)")
+        Db(U, U2034 & "INSERT INTO tblUmsatz VALUES ('S2', #2020-01-03#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S9', #2020-01-04#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S10', #2020-01-06#, 'K1', Null);" &
+              "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 20); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S9', 5)")
+        Db("DatTemp_be.mdb")
+        Assert.False(upd.Tresor_Update2034(P(B), P("DatTemp_be.mdb")))
+        Assert.Empty(w.Texts)
+        Assert.Equal("S2|20", Q(B, "SELECT U_ID, GesamtBrutto FROM tblUmsatz_Detail"))
     End Sub
 
     <Fact>
