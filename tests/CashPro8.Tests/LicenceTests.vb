@@ -71,6 +71,33 @@ Public Class LicenceTests
     End Sub
 
     <Fact>
+    Public Sub Registrierung_UndDemosperre_bleibenNachDemBeendenErhalten()
+        Using lauf As New CashProLauf
+            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET UserAnmeldung = 1, UserAccountName = 'kunde1'")
+            lauf.Starten()
+            lauf.Klicken("Vollversion Aktivieren")
+            lauf.Klicken("Online-Anmeldung")
+            lauf.Bestaetigen("CashPro-Sicherheitsprogrammierung")
+            lauf.Klicken("Abbrechen")
+            Assert.True(lauf.Beendet())
+            File.Delete(lauf.DB & "StartLocked.txt")
+            lauf.Starten()
+            Assert.NotNull(lauf.Fenster("15 Tagen ab!"))
+            lauf.Klicken("Registrieren")
+            lauf.Klicken("Online-Anmeldung")
+            lauf.Bestaetigen("CashPro-Sicherheitsprogrammierung")
+            lauf.Klicken("Abbrechen")
+            Assert.True(lauf.Beendet())
+            File.Delete(lauf.DB & "StartLocked.txt")
+            lauf.Sql(lauf.BackendDB, "DELETE FROM tblOptionen_User")
+            lauf.Starten()
+            Assert.NotNull(lauf.Fenster("Registrierung"))
+            lauf.Klicken("Demoversion starten")
+            Assert.Null(lauf.Fenster("Demoversion - Start", 3))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub NichtRegistriert_ManuelleEingabe_LeerOderFalscherSchluesselWirdAbgelehnt()
         Using lauf As New CashProLauf
             lauf.Starten()
@@ -120,7 +147,7 @@ Public Class LicenceTests
         lauf.Klicken("Vollversion Aktivieren")
         lauf.Klicken("Online-Anmeldung")
         lauf.Bestaetigen("CashPro-Sicherheitsprogrammierung")
-        KlickenBei(lauf, 60, 108, "Kassenwechsel", 484, 311)
+        KlickenBei(lauf, 60, 118, "Kassenwechsel", 484, 311)
         lauf.Klicken(sKnopf)
         Assert.NotNull(lauf.Fenster("CashPro - Login"))
     End Sub
