@@ -9,13 +9,19 @@ Imports FenlaVex
 ''' </summary>
 Module DbJobs
 
-    Public Sub Run(baseDir As String)
+    ''' <summary>The folder Datenbanken\ in the working folder, with copies of the databases the build made.</summary>
+    Public Function Datenbanken(baseDir As String) As String
         Dim dbDir As String = Path.Combine(baseDir, "Datenbanken")
         Directory.CreateDirectory(dbDir)
-        Directory.CreateDirectory(Path.Combine(baseDir, "DatLogs"))
         For Each f In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Datenbanken"))
             If Not File.Exists(Path.Combine(dbDir, Path.GetFileName(f))) Then File.Copy(f, Path.Combine(dbDir, Path.GetFileName(f)))
         Next
+        Return dbDir
+    End Function
+
+    Public Sub Run(baseDir As String)
+        Dim dbDir As String = Datenbanken(baseDir)
+        Directory.CreateDirectory(Path.Combine(baseDir, "DatLogs"))
         Dim tresor = Path.Combine(dbDir, "DatUmsatz_Tresor.accdb")
 
         Console.WriteLine("== TresorUmsatz")

@@ -9,11 +9,7 @@ Imports FenlaVex
 Module LogUpdateJobs
 
     Public Sub Run(baseDir As String)
-        Dim dbDir As String = Path.Combine(baseDir, "Datenbanken")
-        Directory.CreateDirectory(dbDir)
-        For Each f In Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Datenbanken"))
-            If Not File.Exists(Path.Combine(dbDir, Path.GetFileName(f))) Then File.Copy(f, Path.Combine(dbDir, Path.GetFileName(f)))
-        Next
+        Dim dbDir As String = DbJobs.Datenbanken(baseDir)
         LogJobs(Path.Combine(dbDir, "DatLog.accdb"))
         UpdateJobs(dbDir)
     End Sub

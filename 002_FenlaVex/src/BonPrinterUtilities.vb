@@ -17,7 +17,6 @@ Namespace BonPrinterUtilities
 
         'Nummer der Zeichentabelle für ESC t n
         Public Enum PrinterCodepage As Byte
-            Cp437 = 0
             Cp1252 = 16
         End Enum
 
@@ -25,7 +24,6 @@ Namespace BonPrinterUtilities
         Public Enum Alignment As Byte
             Left = 0
             Center = 1
-            Right = 2
         End Enum
 
         Private Sub Send(ParamArray data As Byte())

@@ -58,8 +58,6 @@ Public Class frmKassenwechsel
 
     ' Neue Kasse auf diesem PC einrichten
     Private Sub btnNeueKasse_Click(sender As Object, e As EventArgs) Handles btnNeueKasse.Click
-        iKassenIDNr = 0
-        strPCNameChange = Nothing
         Me.DialogResult = DialogResult.Cancel
         Me.Close()
     End Sub

@@ -81,8 +81,7 @@ Public Class frmProgStart
     End Sub
 
     Public Sub LoginSystem_Starten()
-        Dim cLogin As New clsProgStart
-        cLogin.LoginSystem(FLoginStarten())
+        cProgStart.LoginSystem(FLoginStarten())
     End Sub
 
     ''' <summary>

@@ -13,10 +13,10 @@ Namespace Global.System.Data.OleDb
 
         Private ReadOnly _Offen As New Dictionary(Of String, Integer)(StringComparer.Ordinal)
 
-        Private Function Sperrdatei(sDatei As String) As String
+        ''' <summary>The lock file beside the database sDatei.</summary>
+        Public Function Sperrdatei(sDatei As String) As String
             Dim sEndung As String = If(Path.GetExtension(sDatei).ToLowerInvariant() = ".accdb", ".laccdb", ".ldb")
-            If Path.DirectorySeparatorChar = "/"c Then sDatei = sDatei.Replace("\"c, "/"c)
-            Return Path.ChangeExtension(Path.GetFullPath(sDatei), sEndung)
+            Return Path.ChangeExtension(Path.GetFullPath(OleDbConnection.LocalPath(sDatei)), sEndung)
         End Function
 
         Private Function Eintrag() As Byte()

@@ -49,13 +49,6 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
-    <SqliteFunction(Name:="jet_date", Arguments:=0, FuncType:=FunctionType.Scalar)>
-    Friend Class JetDateFn : Inherits SqliteFunction
-        Public Overrides Function Invoke(args() As Object) As Object
-            Return DateTime.Today.ToOADate()
-        End Function
-    End Class
-
     <SqliteFunction(Name:="jet_left", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Friend Class JetLeft : Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
@@ -72,27 +65,21 @@ Namespace Global.System.Data.OleDb
         End Function
     End Class
 
-    ''' <summary>InStr([start,] text, search), compared as text (ignoring case) as Access does.</summary>
-    <SqliteFunction(Name:="jet_instr", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    ''' <summary>InStr(text, search), compared as text (ignoring case) as Access does.</summary>
+    <SqliteFunction(Name:="jet_instr", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Friend Class JetInStr : Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
-            Dim start = 1
-            If args.Length = 3 Then start = CInt(args(0)) : args = {args(1), args(2)}
             If IsNull(args(0)) OrElse IsNull(args(1)) Then Return DBNull.Value
-            Return Microsoft.VisualBasic.InStr(start, CStr(args(0)), CStr(args(1)), CompareMethod.Text)
+            Return Microsoft.VisualBasic.InStr(1, CStr(args(0)), CStr(args(1)), CompareMethod.Text)
         End Function
     End Class
 
-    ''' <summary>Format(value, pattern): a pattern with date parts formats the value as a date.</summary>
-    <SqliteFunction(Name:="jet_format", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    ''' <summary>Format(date, pattern): the project formats only dates inside SQL.</summary>
+    <SqliteFunction(Name:="jet_format", Arguments:=2, FuncType:=FunctionType.Scalar)>
     Friend Class JetFormat : Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             If IsNull(args(0)) Then Return DBNull.Value
-            Dim fmt = If(args.Length > 1 AndAlso Not IsNull(args(1)), CStr(args(1)), "")
-            If Text.RegularExpressions.Regex.IsMatch(fmt, "[yMdHhns]") OrElse fmt = "" AndAlso TypeOf args(0) Is Double Then
-                Return Microsoft.VisualBasic.Format(ToDate(args(0)), fmt)
-            End If
-            Return Microsoft.VisualBasic.Format(args(0), fmt)
+            Return Microsoft.VisualBasic.Format(ToDate(args(0)), CStr(args(1)))
         End Function
     End Class
 

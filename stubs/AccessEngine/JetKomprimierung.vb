@@ -4,28 +4,18 @@
 ' VACUUM INTO. As with Access, the target must not exist and the source must not be open
 ' (its lock file .ldb/.laccdb present).
 Imports System.IO
-Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
 Namespace Global.System.Data.OleDb
 
     Friend Module JetKomprimierung
 
-        ''' <summary>The file named by "Data Source=" in a connection string.</summary>
-        Public Function DatenquelleAus(sVerbindung As String) As String
-            Dim m As Match = Regex.Match(sVerbindung, "Data Source\s*=\s*([^;]+)", RegexOptions.IgnoreCase)
-            Return If(m.Success, m.Groups(1).Value.Trim().Trim(""""c), sVerbindung)
-        End Function
-
         Public Sub Komprimieren(sQuelle As String, sZiel As String)
-            If Path.DirectorySeparatorChar = "/"c Then
-                sQuelle = sQuelle.Replace("\"c, "/"c)
-                sZiel = sZiel.Replace("\"c, "/"c)
-            End If
+            sQuelle = OleDbConnection.LocalPath(sQuelle)
+            sZiel = OleDbConnection.LocalPath(sZiel)
             If Not File.Exists(sQuelle) Then Throw New FileNotFoundException("Die Datenbank '" & sQuelle & "' wurde nicht gefunden.", sQuelle)
             If File.Exists(sZiel) Then Throw New IOException("Die Datenbank '" & sZiel & "' ist bereits vorhanden.")
-            Dim sSperre As String = Path.ChangeExtension(sQuelle, If(Path.GetExtension(sQuelle).ToLowerInvariant() = ".accdb", ".laccdb", ".ldb"))
-            If File.Exists(sSperre) Then Throw New IOException("Die Datei '" & sQuelle & "' wird bereits verwendet.")
+            If File.Exists(AccessSperrdatei.Sperrdatei(sQuelle)) Then Throw New IOException("Die Datei '" & sQuelle & "' wird bereits verwendet.")
             Using con As New SqliteConnection("Data Source=" & sQuelle)
                 con.Open()
                 Using cmd As New SqliteCommand("VACUUM INTO @Ziel", con)
@@ -44,8 +34,8 @@ Namespace Global.JRO
     ''' <summary>Stand-in for JRO.JetEngine: CompactDatabase(source, target connection strings).</summary>
     Friend Class JetEngine
         Public Sub CompactDatabase(SourceConnection As String, Destconnection As String)
-            Global.System.Data.OleDb.JetKomprimierung.Komprimieren(Global.System.Data.OleDb.JetKomprimierung.DatenquelleAus(SourceConnection),
-                                                                  Global.System.Data.OleDb.JetKomprimierung.DatenquelleAus(Destconnection))
+            Global.System.Data.OleDb.JetKomprimierung.Komprimieren(New Global.System.Data.OleDb.OleDbConnection(SourceConnection).DataSource,
+                                                                  New Global.System.Data.OleDb.OleDbConnection(Destconnection).DataSource)
         End Sub
     End Class
 

@@ -10,19 +10,25 @@ Namespace Global.System.Data.OleDb
 
     Friend Module JetSchema
 
-        Private Function Query(c As SqliteConnection, sql As String) As DataTable
+        ''' <summary>The rows of sql; werte bind to @p0, @p1, ...</summary>
+        Private Function Query(c As SqliteConnection, sql As String, ParamArray werte As Object()) As DataTable
             Dim dt As New DataTable
-            Using cmd As New SqliteCommand(sql, c), r = cmd.ExecuteReader()
-                For i = 0 To r.FieldCount - 1
-                    dt.Columns.Add(r.GetName(i), GetType(Object))
+            Using cmd As New SqliteCommand(sql, c)
+                For i = 0 To werte.Length - 1
+                    cmd.Parameters.AddWithValue("@p" & i, werte(i))
                 Next
-                While r.Read()
-                    Dim vals(r.FieldCount - 1) As Object
+                Using r = cmd.ExecuteReader()
                     For i = 0 To r.FieldCount - 1
-                        vals(i) = If(r.IsDBNull(i), Nothing, r.GetValue(i))
+                        dt.Columns.Add(r.GetName(i), GetType(Object))
                     Next
-                    dt.Rows.Add(vals)
-                End While
+                    While r.Read()
+                        Dim vals(r.FieldCount - 1) As Object
+                        For i = 0 To r.FieldCount - 1
+                            vals(i) = If(r.IsDBNull(i), Nothing, r.GetValue(i))
+                        Next
+                        dt.Rows.Add(vals)
+                    End While
+                End Using
             End Using
             Return dt
         End Function
@@ -51,43 +57,35 @@ Namespace Global.System.Data.OleDb
         Private Function NewTable(name As String, ParamArray cols() As String) As DataTable
             Dim dt As New DataTable(name)
             For Each col In cols
-                Dim p = col.Split(":"c)
-                dt.Columns.Add(p(0), If(p.Length > 1, Type.GetType(p(1)), GetType(String)))
+                dt.Columns.Add(col)
             Next
             Return dt
         End Function
 
+        ''' <summary>The rowsets with the columns the code reads; only the Indexes rowset is restricted (by table).</summary>
         Public Function GetSchema(c As SqliteConnection, schema As Guid, restrictions As Object()) As DataTable
-            If schema = OleDbSchemaGuid.Tables Then Return Tables(c, restrictions)
+            If schema = OleDbSchemaGuid.Tables Then Return Tables(c)
             If schema = OleDbSchemaGuid.Indexes Then Return Indexes(c, restrictions)
-            If schema = OleDbSchemaGuid.Referential_Constraints Then Return ReferentialConstraints(c, restrictions)
+            If schema = OleDbSchemaGuid.Referential_Constraints Then Return ReferentialConstraints(c)
             Throw New OleDbException("The schema rowset " & schema.ToString() & " is not supported.")
         End Function
 
-        ''' <summary>Restrictions: catalog, schema, TABLE_NAME, TABLE_TYPE.</summary>
-        Private Function Tables(c As SqliteConnection, restrictions As Object()) As DataTable
-            Dim dt = NewTable("Tables", "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "TABLE_TYPE", "TABLE_GUID:System.Guid", "DESCRIPTION",
-                              "TABLE_PROPID:System.Int64", "DATE_CREATED:System.DateTime", "DATE_MODIFIED:System.DateTime")
+        Private Function Tables(c As SqliteConnection) As DataTable
+            Dim dt = NewTable("Tables", "TABLE_NAME", "TABLE_TYPE")
             For Each t In TableNames(c)
-                If Matches(t, Restriction(restrictions, 2)) AndAlso Matches("TABLE", Restriction(restrictions, 3)) Then
-                    dt.Rows.Add(Nothing, Nothing, t, "TABLE")
-                End If
+                dt.Rows.Add(t, "TABLE")
             Next
             Return dt
         End Function
 
         ''' <summary>One row per index column, the primary key as index "PrimaryKey". Restrictions:
-        ''' catalog, schema, INDEX_NAME, TYPE, TABLE_NAME.</summary>
+        ''' catalog, schema, INDEX_NAME, TYPE, TABLE_NAME (only TABLE_NAME is used).</summary>
         Private Function Indexes(c As SqliteConnection, restrictions As Object()) As DataTable
-            Dim dt = NewTable("Indexes", "TABLE_CATALOG", "TABLE_SCHEMA", "TABLE_NAME", "INDEX_CATALOG", "INDEX_SCHEMA", "INDEX_NAME",
-                              "PRIMARY_KEY:System.Boolean", "UNIQUE:System.Boolean", "CLUSTERED:System.Boolean", "TYPE:System.Int32",
-                              "NULLS:System.Int32", "ORDINAL_POSITION:System.Int64", "COLUMN_NAME", "COLLATION:System.Int16")
+            Dim dt = NewTable("Indexes", "TABLE_NAME", "INDEX_NAME", "COLUMN_NAME")
             For Each t In TableNames(c)
                 If Not Matches(t, Restriction(restrictions, 4)) Then Continue For
                 For Each col As DataRow In Query(c, "PRAGMA table_info(" & Quote(t) & ")").Rows
-                    If CLng(col("pk")) > 0 AndAlso Matches("PrimaryKey", Restriction(restrictions, 2)) Then
-                        dt.Rows.Add(Nothing, Nothing, t, Nothing, Nothing, "PrimaryKey", True, True, False, 1, 1, CLng(col("pk")), CStr(col("name")), 1)
-                    End If
+                    If CLng(col("pk")) > 0 Then dt.Rows.Add(t, "PrimaryKey", CStr(col("name")))
                 Next
                 For Each ix As DataRow In Query(c, "PRAGMA index_list(" & Quote(t) & ")").Rows
                     If CStr(ix("origin")) = "pk" Then Continue For
@@ -95,20 +93,19 @@ Namespace Global.System.Data.OleDb
                     If name.StartsWith(t & "_", StringComparison.OrdinalIgnoreCase) Then name = name.Substring(t.Length + 1)
                     Dim cols = Query(c, "PRAGMA index_info(" & Quote(CStr(ix("name"))) & ")")
                     If name.StartsWith("sqlite_autoindex") AndAlso cols.Rows.Count > 0 Then name = CStr(cols.Rows(0)("name"))
-                    If Not Matches(name, Restriction(restrictions, 2)) Then Continue For
                     For Each ic As DataRow In cols.Rows
-                        dt.Rows.Add(Nothing, Nothing, t, Nothing, Nothing, name, False, CLng(ix("unique")) <> 0, False, 1, 1, CLng(ic("seqno")) + 1, CStr(ic("name")), 1)
+                        dt.Rows.Add(t, name, CStr(ic("name")))
                     Next
                 Next
             Next
             Return dt
         End Function
 
-        ''' <summary>Foreign keys: name, referenced table, columns and rules of each, from the table SQL.</summary>
-        Public Function ForeignKeys(c As SqliteConnection) As List(Of String())
-            Dim l As New List(Of String())
+        ''' <summary>The names of the foreign keys, from the table SQL (else as Access names a relationship).</summary>
+        Private Function ForeignKeys(c As SqliteConnection) As List(Of String)
+            Dim l As New List(Of String)
             For Each t In TableNames(c)
-                Dim sql = CStr(Query(c, "SELECT sql FROM sqlite_master WHERE type='table' AND name='" & t.Replace("'", "''") & "'").Rows(0)(0))
+                Dim sql = CStr(Query(c, "SELECT sql FROM sqlite_master WHERE type='table' AND name=@p0", t).Rows(0)(0))
                 Dim named = Regex.Matches(sql, "CONSTRAINT\s+[\[""]?([^\]""\s]+)[\]""]?\s+FOREIGN\s+KEY\s*\(\s*[\[""]?([^\]"",\s)]+)", RegexOptions.IgnoreCase)
                 Dim seen As New HashSet(Of Long)
                 For Each fk As DataRow In Query(c, "PRAGMA foreign_key_list(" & Quote(t) & ")").Rows
@@ -117,20 +114,16 @@ Namespace Global.System.Data.OleDb
                     For Each m As Match In named
                         If m.Groups(2).Value.Equals(CStr(fk("from")), StringComparison.OrdinalIgnoreCase) Then name = m.Groups(1).Value
                     Next
-                    l.Add({name, t, CStr(fk("from")), CStr(fk("table")), CStr(fk("to")), CStr(fk("on_update")), CStr(fk("on_delete"))})
+                    l.Add(name)
                 Next
             Next
             Return l
         End Function
 
-        ''' <summary>Restrictions: catalog, schema, CONSTRAINT_NAME.</summary>
-        Private Function ReferentialConstraints(c As SqliteConnection, restrictions As Object()) As DataTable
-            Dim dt = NewTable("Referential_Constraints", "CONSTRAINT_CATALOG", "CONSTRAINT_SCHEMA", "CONSTRAINT_NAME", "UNIQUE_CONSTRAINT_CATALOG",
-                              "UNIQUE_CONSTRAINT_SCHEMA", "UNIQUE_CONSTRAINT_NAME", "MATCH_OPTION", "UPDATE_RULE", "DELETE_RULE", "DESCRIPTION")
-            For Each fk In ForeignKeys(c)
-                If Matches(fk(0), Restriction(restrictions, 2)) Then
-                    dt.Rows.Add(Nothing, Nothing, fk(0), Nothing, Nothing, "PrimaryKey", "NONE", fk(5), fk(6), Nothing)
-                End If
+        Private Function ReferentialConstraints(c As SqliteConnection) As DataTable
+            Dim dt = NewTable("Referential_Constraints", "CONSTRAINT_NAME")
+            For Each name In ForeignKeys(c)
+                dt.Rows.Add(name)
             Next
             Return dt
         End Function
@@ -138,13 +131,13 @@ Namespace Global.System.Data.OleDb
         ''' <summary>Rebuilds a table from its CREATE TABLE text changed by alter, keeping the rows of the
         ''' columns both versions have and the indexes whose columns remain.</summary>
         Public Sub RebuildTable(c As SqliteConnection, table As String, alter As Func(Of String, String))
-            Dim rows = Query(c, "SELECT sql FROM sqlite_master WHERE type='table' AND name='" & table.Replace("'", "''") & "'")
+            Dim rows = Query(c, "SELECT sql FROM sqlite_master WHERE type='table' AND name=@p0", table)
             If rows.Rows.Count = 0 Then Throw New OleDbException("The Microsoft Access database engine cannot find the input table or query '" & table & "'.")
             Dim create = alter(CStr(rows.Rows(0)(0)))
             Dim tmp = table & "__neu"
             create = Regex.Replace(create, "^\s*CREATE\s+TABLE\s+(\[[^\]]+\]|""[^""]+""|\S+)", "CREATE TABLE " & Quote(tmp), RegexOptions.IgnoreCase)
             Dim indexSql As New List(Of String)
-            For Each r As DataRow In Query(c, "SELECT sql FROM sqlite_master WHERE type='index' AND tbl_name='" & table.Replace("'", "''") & "' AND sql IS NOT NULL").Rows
+            For Each r As DataRow In Query(c, "SELECT sql FROM sqlite_master WHERE type='index' AND tbl_name=@p0 AND sql IS NOT NULL", table).Rows
                 indexSql.Add(CStr(r(0)))
             Next
             Exec(c, "PRAGMA foreign_keys=OFF")
@@ -185,16 +178,13 @@ Namespace Global.System.Data.OleDb
             Dim t = Regex.Replace(If(declared, ""), "\(.*$", "").Trim().ToUpperInvariant()
             Select Case t
                 Case "" : Return Nothing
-                Case "DATETIME", "DATE", "TIME", "TIMESTAMP" : Return GetType(DateTime)
-                Case "CURRENCY", "MONEY", "DECIMAL", "NUMERIC" : Return GetType(Decimal)
-                Case "BIT", "YESNO", "BOOLEAN", "BOOL", "LOGICAL" : Return GetType(Boolean)
+                Case "DATETIME" : Return GetType(DateTime)
+                Case "CURRENCY" : Return GetType(Decimal)
+                Case "BIT" : Return GetType(Boolean)
                 Case "TINYINT", "BYTE" : Return GetType(Byte)
-                Case "SMALLINT", "SHORT" : Return GetType(Short)
-                Case "INTEGER", "INT", "LONG", "COUNTER", "AUTOINCREMENT" : Return GetType(Integer)
-                Case "BIGINT" : Return GetType(Long)
-                Case "DOUBLE", "FLOAT" : Return GetType(Double)
-                Case "REAL", "SINGLE" : Return GetType(Single)
-                Case "BLOB", "OLEOBJECT", "LONGBINARY", "BINARY" : Return GetType(Byte())
+                Case "SMALLINT" : Return GetType(Short)
+                Case "INTEGER" : Return GetType(Integer)
+                Case "DOUBLE" : Return GetType(Double)
                 Case Else : Return GetType(String)
             End Select
         End Function

@@ -18,15 +18,10 @@ Namespace Global.System.Data.OleDb
         Public Names As New List(Of String)
         ''' <summary>For each placeholder in order: the column it is compared with or written to.</summary>
         Public ParamColumns As New List(Of String)
-        ''' <summary>Database files the statement reaches (alias -> path), attached before it runs.</summary>
-        Public Attach As New Dictionary(Of String, String)
         ''' <summary>Set by a step for a statement SQLite lacks: it is done by this instead.</summary>
         Public Custom As Action(Of Mono.Data.Sqlite.SqliteConnection)
         Public Owner As OleDbConnection
 
-        Public Function Lit(i As Integer) As String
-            Return Literals(i)
-        End Function
         Public Function Name(token As String) As String
             Dim m = Regex.Match(token, "^\x02(\d+)\x02$")
             If m.Success Then Return Names(CInt(m.Groups(1).Value))
@@ -60,8 +55,7 @@ Namespace Global.System.Data.OleDb
             Pair("VBA functions", AddressOf VbaFunctions),
             Pair("Dates joined into text", AddressOf DateConcatenation),
             Pair("@@IDENTITY", AddressOf Identity),
-            Pair("DELETE with a field list", AddressOf DeleteFields),
-            Pair("DELETE * / DELETE t.*", AddressOf DeleteStar),
+            Pair("DELETE * / DELETE with a field list", AddressOf DeleteFields),
             Pair("TOP n", AddressOf TopN),
             Pair("UPDATE t SET t.c", AddressOf UpdateQualifiedSet),
             Pair("Cross-database [path].table", AddressOf PathTable),
@@ -70,7 +64,6 @@ Namespace Global.System.Data.OleDb
             Pair("UPDATE over joined tables", AddressOf UpdateJoin),
             Pair("INSERT INTO t SELECT by column name", AddressOf InsertByName),
             Pair("SELECT ... INTO with the source types", AddressOf SelectIntoTyped),
-            Pair("SELECT ... INTO", AddressOf SelectInto),
             Pair("CREATE INDEX names per table", AddressOf IndexNames),
             Pair("DDL types", AddressOf DdlTypes),
             Pair("ADD without COLUMN", AddressOf AddColumn),
@@ -193,7 +186,7 @@ Namespace Global.System.Data.OleDb
 
         ''' <summary>VBA functions inside SQL run as the jet_ functions in JetFunctions.vb.</summary>
         Public ReadOnly VbaFunctionNames As New List(Of String) From {
-            "Now", "Date", "Format", "Left", "Right", "InStr", "CDate", "IsDate", "IIf", "DateSerial", "DateAdd"}
+            "Now", "Format", "Left", "Right", "InStr", "CDate", "IsDate", "IIf", "DateSerial", "DateAdd"}
 
         Private Function VbaFunctions(s As String, st As JetStatement) As String
             Dim names = String.Join("|", VbaFunctionNames)
@@ -202,10 +195,6 @@ Namespace Global.System.Data.OleDb
 
         Private Function Identity(s As String, st As JetStatement) As String
             Return Regex.Replace(s, "@@IDENTITY", "last_insert_rowid()", RegexOptions.IgnoreCase)
-        End Function
-
-        Private Function DeleteStar(s As String, st As JetStatement) As String
-            Return Regex.Replace(s, "^(\s*DELETE)\s+(?:" & NameTok & "\.)?\*\s+(FROM\b)", "$1 $2", RegexOptions.IgnoreCase)
         End Function
 
         Private Function TopN(s As String, st As JetStatement) As String
@@ -230,17 +219,11 @@ Namespace Global.System.Data.OleDb
             Return p.Contains("\") OrElse p.Contains("/") OrElse Regex.IsMatch(p, "\.(mdb|accdb)$", RegexOptions.IgnoreCase)
         End Function
 
-        Private Function AliasFor(path As String, st As JetStatement) As String
-            Dim a = st.Owner.AliasFor(path)
-            st.Attach(a) = path
-            Return a
-        End Function
-
         Private Function PathTable(s As String, st As JetStatement) As String
             Return Regex.Replace(s, "\x02(\d+)\x02\.", Function(m)
                                                           Dim p = st.Names(CInt(m.Groups(1).Value))
                                                           If Not IsDbPath(p) Then Return m.Value
-                                                          Return AliasFor(p, st) & "."
+                                                          Return st.Owner.AliasFor(p) & "."
                                                       End Function)
         End Function
 
@@ -248,35 +231,26 @@ Namespace Global.System.Data.OleDb
             Return Regex.Replace(s, "(" & NameTok & ")\s+IN\s+\x01(\d+)\x01", Function(m)
                                                                                  Dim p = st.Literals(CInt(m.Groups(2).Value)).Replace("''", "'")
                                                                                  If Not IsDbPath(p) Then Return m.Value
-                                                                                 Return AliasFor(p, st) & "." & m.Groups(1).Value
+                                                                                 Return st.Owner.AliasFor(p) & "." & m.Groups(1).Value
                                                                              End Function, RegexOptions.IgnoreCase)
-        End Function
-
-        Private Function SelectInto(s As String, st As JetStatement) As String
-            Return Regex.Replace(s, "^\s*SELECT\s+(.*?)\s+INTO\s+(\S+)\s+FROM\s", "CREATE TABLE $2 AS SELECT $1 FROM ", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         End Function
 
         ''' <summary>Access scopes index names to their table, SQLite to the database: the SQLite name
         ''' is table_name, and the schema rowsets give back the Access name.</summary>
         Private Function IndexNames(s As String, st As JetStatement) As String
-            s = Regex.Replace(s, "^(\s*CREATE\s+(?:UNIQUE\s+)?INDEX\s+)(" & NameTok & ")(\s+ON\s+)(" & NameTok & ")",
-                              Function(m) m.Groups(1).Value & "[" & st.Name(m.Groups(4).Value) & "_" & st.Name(m.Groups(2).Value) & "]" & m.Groups(3).Value & m.Groups(4).Value,
-                              RegexOptions.IgnoreCase)
-            Return Regex.Replace(s, "^(\s*DROP\s+INDEX\s+)(" & NameTok & ")\s+ON\s+(" & NameTok & ")",
-                                 Function(m) m.Groups(1).Value & "[" & st.Name(m.Groups(3).Value) & "_" & st.Name(m.Groups(2).Value) & "]", RegexOptions.IgnoreCase)
+            Return Regex.Replace(s, "^(\s*CREATE\s+(?:UNIQUE\s+)?INDEX\s+)(" & NameTok & ")(\s+ON\s+)(" & NameTok & ")",
+                                 Function(m) m.Groups(1).Value & "[" & st.Name(m.Groups(4).Value) & "_" & st.Name(m.Groups(2).Value) & "]" & m.Groups(3).Value & m.Groups(4).Value,
+                                 RegexOptions.IgnoreCase)
         End Function
 
         ''' <summary>Access column types to the SQLite declared types the readers map back.</summary>
         Public ReadOnly DdlTypeMap As New List(Of KeyValuePair(Of String, String)) From {
             New KeyValuePair(Of String, String)("Counter(?:\s*\(\s*\d+\s*,\s*\d+\s*\))?(?:\s+CONSTRAINT\s+" & NameTok & ")?(?:\s+PRIMARY\s+KEY)?", "INTEGER PRIMARY KEY AUTOINCREMENT"),
-            New KeyValuePair(Of String, String)("YesNo|Bit|Logical", "BIT"),
-            New KeyValuePair(Of String, String)("Memo|LongText", "LONGTEXT"),
+            New KeyValuePair(Of String, String)("YesNo", "BIT"),
+            New KeyValuePair(Of String, String)("Memo", "LONGTEXT"),
             New KeyValuePair(Of String, String)("Byte", "TINYINT"),
             New KeyValuePair(Of String, String)("Int|Long", "INTEGER"),
-            New KeyValuePair(Of String, String)("Short", "SMALLINT"),
-            New KeyValuePair(Of String, String)("Date|Time", "DATETIME"),
-            New KeyValuePair(Of String, String)("Single", "REAL"),
-            New KeyValuePair(Of String, String)("Money", "CURRENCY")
+            New KeyValuePair(Of String, String)("Date", "DATETIME")
         }
 
         Private Function DdlTypes(s As String, st As JetStatement) As String

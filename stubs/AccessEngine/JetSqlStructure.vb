@@ -131,11 +131,11 @@ Namespace Global.System.Data.OleDb
             Return l
         End Function
 
-        ''' <summary>DELETE with a field list: Access deletes whole rows, over joined tables those of the
+        ''' <summary>DELETE *, t.* or a field list: Access deletes whole rows, over joined tables those of the
         ''' table named with .* in the list.</summary>
         Public Function DeleteFields(s As String, st As JetStatement) As String
             Dim m = Regex.Match(s, "^\s*DELETE\s+(.+?)\s+FROM\s+(.*?)(?:\s+WHERE\s+(.*?))?\s*;?\s*$", Opt)
-            If Not m.Success OrElse Regex.IsMatch(m.Groups(1).Value, "^(" & JetSql.NameTok & "\.)?\*$") AndAlso Not m.Groups(2).Value.ToUpperInvariant().Contains("JOIN") Then Return s
+            If Not m.Success Then Return s
             Dim where = If(m.Groups(3).Success, " WHERE " & m.Groups(3).Value, "")
             If Not m.Groups(2).Value.ToUpperInvariant().Contains("JOIN") Then Return "DELETE FROM " & m.Groups(2).Value & where
             Dim t = Regex.Match(m.Groups(1).Value, "(" & JetSql.NameTok & ")\.\*\s*$").Groups(1).Value
@@ -190,7 +190,7 @@ Namespace Global.System.Data.OleDb
         Public Function DateConcatenation(s As String, st As JetStatement) As String
             If Not s.Contains("||") Then Return s
             Dim c = st.Owner.Sqlite
-            Dim operand = "(?:jet_(?:dateserial|dateadd|cdate|now|date)\((?:[^()]|\((?:[^()]|\([^()]*\))*\))*\)|" & JetSql.ColRef & "(?![\w\x02(]))"
+            Dim operand = "(?:jet_(?:dateserial|dateadd|cdate|now)\((?:[^()]|\((?:[^()]|\([^()]*\))*\))*\)|" & JetSql.ColRef & "(?![\w\x02(]))"
             s = Regex.Replace(s, "(?<=\|\|\s*)" & operand & "|" & operand & "(?=\s*\|\|)",
                               Function(x) If(x.Value.StartsWith("jet_", StringComparison.OrdinalIgnoreCase) OrElse
                                              JetSchema.IsDateColumn(c, st.Name(Regex.Replace(x.Value, "^.*[.!]", ""))), "jet_datetext(" & x.Value & ")", x.Value), RegexOptions.IgnoreCase)

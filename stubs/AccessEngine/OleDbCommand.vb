@@ -16,10 +16,6 @@ Namespace Global.System.Data.OleDb
         Public Sub New()
         End Sub
 
-        Public Sub New(cmdText As String)
-            CommandText = cmdText
-        End Sub
-
         Public Sub New(cmdText As String, connection As OleDbConnection)
             CommandText = cmdText
             oConnection = connection
@@ -73,10 +69,6 @@ Namespace Global.System.Data.OleDb
             Return New OleDbParameter()
         End Function
 
-        Public Shadows Function CreateParameter() As OleDbParameter
-            Return New OleDbParameter()
-        End Function
-
         ''' <summary>The SQLite command for the text, or Nothing when a step did the work itself.</summary>
         Private Function Translate() As SqliteCommand
             If oConnection Is Nothing Then Throw New InvalidOperationException("ExecuteReader: Connection property has not been initialized.")
@@ -109,7 +101,6 @@ Namespace Global.System.Data.OleDb
             If TypeOf v Is String AndAlso column IsNot Nothing AndAlso IsDate(v) AndAlso JetSchema.IsDateColumn(c, column) Then
                 Return CDate(v).ToOADate()
             End If
-            If TypeOf v Is Guid Then Return v.ToString()
             Return v
         End Function
 

@@ -19,27 +19,6 @@ Namespace Global.System.Data.OleDb
             DataAdapter = adapter
         End Sub
 
-        Public Shadows Property DataAdapter As OleDbDataAdapter
-            Get
-                Return CType(MyBase.DataAdapter, OleDbDataAdapter)
-            End Get
-            Set(value As OleDbDataAdapter)
-                MyBase.DataAdapter = value
-            End Set
-        End Property
-
-        Public Shadows Function GetInsertCommand() As OleDbCommand
-            Return CType(MyBase.GetInsertCommand(), OleDbCommand)
-        End Function
-
-        Public Shadows Function GetUpdateCommand() As OleDbCommand
-            Return CType(MyBase.GetUpdateCommand(), OleDbCommand)
-        End Function
-
-        Public Shadows Function GetDeleteCommand() As OleDbCommand
-            Return CType(MyBase.GetDeleteCommand(), OleDbCommand)
-        End Function
-
         Protected Overrides Sub ApplyParameterInfo(parameter As DbParameter, row As DataRow, statementType As StatementType, whereClause As Boolean)
         End Sub
 

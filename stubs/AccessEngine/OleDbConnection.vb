@@ -107,12 +107,8 @@ Namespace Global.System.Data.OleDb
             Throw New NotSupportedException()
         End Function
 
-        Public Shadows Function CreateCommand() As OleDbCommand
-            Return New OleDbCommand("", Me)
-        End Function
-
         Protected Overrides Function CreateDbCommand() As DbCommand
-            Return CreateCommand()
+            Return New OleDbCommand("", Me)
         End Function
 
         Public Function GetOleDbSchemaTable(schema As Guid, restrictions As Object()) As DataTable
@@ -126,7 +122,10 @@ Namespace Global.System.Data.OleDb
             If Not attached.TryGetValue(file, a) Then
                 If Not IO.File.Exists(file) Then Throw New OleDbException("Could not find file '" & file & "'.")
                 a = "db" & (attached.Count + 1)
-                JetSchema.Exec(Sqlite, "ATTACH DATABASE '" & file.Replace("'", "''") & "' AS " & a)
+                Using cmd As New SqliteCommand("ATTACH DATABASE @Datei AS " & a, Sqlite)
+                    cmd.Parameters.AddWithValue("@Datei", file)
+                    cmd.ExecuteNonQuery()
+                End Using
                 attached(file) = a
             End If
             Return a

@@ -10,9 +10,6 @@ Namespace Global.System.Data.OleDb
 
         Public Event RowUpdating As EventHandler(Of RowUpdatingEventArgs)
 
-        Public Sub New()
-        End Sub
-
         Public Sub New(selectCommand As OleDbCommand)
             Me.SelectCommand = selectCommand
         End Sub
@@ -27,33 +24,6 @@ Namespace Global.System.Data.OleDb
             End Get
             Set(value As OleDbCommand)
                 MyBase.SelectCommand = value
-            End Set
-        End Property
-
-        Public Shadows Property InsertCommand As OleDbCommand
-            Get
-                Return CType(MyBase.InsertCommand, OleDbCommand)
-            End Get
-            Set(value As OleDbCommand)
-                MyBase.InsertCommand = value
-            End Set
-        End Property
-
-        Public Shadows Property UpdateCommand As OleDbCommand
-            Get
-                Return CType(MyBase.UpdateCommand, OleDbCommand)
-            End Get
-            Set(value As OleDbCommand)
-                MyBase.UpdateCommand = value
-            End Set
-        End Property
-
-        Public Shadows Property DeleteCommand As OleDbCommand
-            Get
-                Return CType(MyBase.DeleteCommand, OleDbCommand)
-            End Get
-            Set(value As OleDbCommand)
-                MyBase.DeleteCommand = value
             End Set
         End Property
 

@@ -8,7 +8,6 @@ Namespace Global.System.Data.OleDb
         Inherits DbParameter
 
         Private oValue As Object
-        Private eOleDbType As OleDbType = OleDbType.VarWChar
         Private eDbType As DbType = DbType.String
 
         Public Sub New()
@@ -19,24 +18,10 @@ Namespace Global.System.Data.OleDb
             Me.Value = value
         End Sub
 
+        ''' <summary>The type is not kept: the value binds as it is given (see OleDbCommand.Bind).</summary>
         Public Sub New(name As String, dataType As OleDbType)
             ParameterName = name
-            OleDbType = dataType
         End Sub
-
-        Public Sub New(name As String, dataType As OleDbType, size As Integer)
-            Me.New(name, dataType)
-            Me.Size = size
-        End Sub
-
-        Public Property OleDbType As OleDbType
-            Get
-                Return eOleDbType
-            End Get
-            Set(value As OleDbType)
-                eOleDbType = value
-            End Set
-        End Property
 
         Public Overrides Property DbType As DbType
             Get
@@ -67,10 +52,6 @@ Namespace Global.System.Data.OleDb
         Public Overrides Sub ResetDbType()
             eDbType = DbType.String
         End Sub
-
-        Public Overrides Function ToString() As String
-            Return ParameterName
-        End Function
 
     End Class
 End Namespace

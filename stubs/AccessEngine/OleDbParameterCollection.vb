@@ -20,35 +20,21 @@ Namespace Global.System.Data.OleDb
             Return Add(New OleDbParameter(name, dataType))
         End Function
 
-        Public Overloads Function Add(name As String, dataType As OleDbType, size As Integer) As OleDbParameter
-            Return Add(New OleDbParameter(name, dataType, size))
-        End Function
-
-        Public Function AddWithValue(name As String, value As Object) As OleDbParameter
-            Return Add(New OleDbParameter(name, value))
-        End Function
-
         Public Overloads Overrides Function Add(value As Object) As Integer
             items.Add(CType(value, OleDbParameter))
             Return items.Count - 1
         End Function
 
-        Default Public Overloads Property Item(index As Integer) As OleDbParameter
+        Default Public Overloads ReadOnly Property Item(index As Integer) As OleDbParameter
             Get
                 Return items(index)
             End Get
-            Set(value As OleDbParameter)
-                items(index) = value
-            End Set
         End Property
 
-        Default Public Overloads Property Item(name As String) As OleDbParameter
+        Default Public Overloads ReadOnly Property Item(name As String) As OleDbParameter
             Get
                 Return items(IndexOf(name))
             End Get
-            Set(value As OleDbParameter)
-                items(IndexOf(name)) = value
-            End Set
         End Property
 
         Public Overrides ReadOnly Property Count As Integer

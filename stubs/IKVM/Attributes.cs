@@ -1,5 +1,5 @@
 // Stand-in for the IKVM runtime (IKVM.Runtime): the metadata attributes that IKVM-compiled code carries.
-// They only hold what they are given; nothing here reads them.
+// They take what the compiled code gives them; nothing reads it back.
 using System;
 
 namespace IKVM.Attributes
@@ -18,22 +18,18 @@ namespace IKVM.Attributes
 
 	public sealed class ModifiersAttribute : Attribute
 	{
-		public ModifiersAttribute(Modifiers modifiers) { Modifiers = modifiers; }
-		public Modifiers Modifiers { get; }
+		public ModifiersAttribute(Modifiers modifiers) { }
 	}
 
 	public sealed class SignatureAttribute : Attribute
 	{
-		public SignatureAttribute(string signature) { Signature = signature; }
-		public string Signature { get; }
+		public SignatureAttribute(string signature) { }
 	}
 
 	public sealed class LineNumberTableAttribute : Attribute
 	{
-		public LineNumberTableAttribute(ushort lineNumber) { LineNumber = lineNumber; }
-		public LineNumberTableAttribute(byte[] table) { Table = table; }
-		public ushort LineNumber { get; }
-		public byte[] Table { get; }
+		public LineNumberTableAttribute(ushort lineNumber) { }
+		public LineNumberTableAttribute(byte[] table) { }
 	}
 
 	public sealed class HideFromJavaAttribute : Attribute

@@ -10,7 +10,6 @@ namespace java.lang
 	{
 		internal Class(Type type) { Type = type; }
 		internal Type Type { get; }
-		public override string ToString() { return "class " + Type.FullName; }
 	}
 
 	/// <summary>Base of every Java enum: the constant's name and ordinal.</summary>

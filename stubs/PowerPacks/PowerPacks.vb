@@ -4,7 +4,6 @@
 Public MustInherit Class Shape
     Public Property Name As String
     Public Property BorderColor As Color = SystemColors.WindowText
-    Friend Parent As ShapeContainer
 
     Friend MustOverride Sub Zeichnen(g As Graphics)
 End Class
@@ -34,10 +33,7 @@ Public Class ShapeCollection
     End Sub
 
     Public Overloads Sub AddRange(shapes As Shape())
-        For Each s As Shape In shapes
-            s.Parent = _owner
-            Add(s)
-        Next
+        MyBase.AddRange(shapes)
         _owner.Invalidate()
     End Sub
 End Class

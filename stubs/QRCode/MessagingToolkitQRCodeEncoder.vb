@@ -9,10 +9,7 @@ Namespace MessagingToolkit.QRCode.Codec
         End Enum
 
         Public Enum ERROR_CORRECTION
-            L
             M
-            Q
-            H
         End Enum
 
         ''' <summary>Character set of the text in byte mode, e.g. "UTF-8".</summary>
@@ -25,21 +22,11 @@ Namespace MessagingToolkit.QRCode.Codec
 
         Public Property QRCodeErrorCorrect As ERROR_CORRECTION = ERROR_CORRECTION.M
 
-        ''' <summary>Pixels per module.</summary>
-        Public Property QRCodeScale As Integer = 4
-
+        ''' <summary>The code drawn with 4 pixels per module (as ThoughtWorks' encoder draws it).</summary>
         Public Function Encode(content As String) As Bitmap
-            Dim version As Integer = If(QRCodeVersion > 0, QRCodeVersion, -1)
             Dim utf8 As Boolean = String.Equals(CharacterSet, "UTF-8", StringComparison.OrdinalIgnoreCase)
             Dim ecc = CType([Enum].Parse(GetType(QRCoder.QRCodeGenerator.ECCLevel), QRCodeErrorCorrect.ToString()), QRCoder.QRCodeGenerator.ECCLevel)
-            Using generator As New QRCoder.QRCodeGenerator()
-                Using data = generator.CreateQrCode(content, ecc, utf8, False,
-                                                   QRCoder.QRCodeGenerator.EciMode.Default, version)
-                    Using qr As New QRCoder.QRCode(data)
-                        Return qr.GetGraphic(QRCodeScale)
-                    End Using
-                End Using
-            End Using
+            Return Global.ThoughtWorks.QRCode.Codec.QRCodeEncoder.Draw(content, ecc, utf8, QRCodeVersion, 4)
         End Function
 
     End Class

@@ -11,12 +11,16 @@ Namespace ThoughtWorks.QRCode.Codec
         Public Property QRCodeVersion As Integer = 0
 
         Public Function Encode(content As String) As Bitmap
-            Dim version As Integer = If(QRCodeVersion > 0, QRCodeVersion, -1)
+            Return Draw(content, QRCoder.QRCodeGenerator.ECCLevel.M, False, QRCodeVersion, QRCodeScale)
+        End Function
+
+        ''' <summary>The code drawn by QRCoder (also for MessagingToolkit's encoder stand-in).</summary>
+        Friend Shared Function Draw(content As String, ecc As QRCoder.QRCodeGenerator.ECCLevel, utf8 As Boolean, version As Integer, scale As Integer) As Bitmap
             Using generator As New QRCoder.QRCodeGenerator()
-                Using data = generator.CreateQrCode(content, QRCoder.QRCodeGenerator.ECCLevel.M, False, False,
-                                                   QRCoder.QRCodeGenerator.EciMode.Default, version)
+                Using data = generator.CreateQrCode(content, ecc, utf8, False,
+                                                   QRCoder.QRCodeGenerator.EciMode.Default, If(version > 0, version, -1))
                     Using qr As New QRCoder.QRCode(data)
-                        Return qr.GetGraphic(QRCodeScale)
+                        Return qr.GetGraphic(scale)
                     End Using
                 End Using
             End Using

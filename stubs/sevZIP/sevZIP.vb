@@ -14,7 +14,6 @@ Public Module modSevZIP
     Private _Rate As Int32 = 6
     Private _TempPfad As String = Nothing
     Private _RootDir As String = Nothing
-    Private _Sprache As Int32 = 1
 
     ' Setzt die Einstellungen zurück (der Lizenzschlüssel wird nicht geprüft).
     Public Function sevZIP_Init(ByVal sKey As String) As Int32
@@ -25,8 +24,8 @@ Public Module modSevZIP
         Return 0
     End Function
 
+    ' Der Stand-in gibt keine Meldungen aus: die Sprache bleibt ohne Wirkung.
     Public Function sevZIP_SetLanguage(ByVal iLanguage As Int32) As Int32
-        _Sprache = iLanguage
         Return 0
     End Function
 

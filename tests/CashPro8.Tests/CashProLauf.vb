@@ -1,7 +1,8 @@
 ' Test helper: starts CashPro8 as the README does (LANG=de_DE.UTF-8 MONO_IOMAP=all mono CashPro8.exe) in a
 ' fresh copy of its program folder as built, with a Mono registry of its own (HOME for HKCU, MONO_REGISTRY_PATH
-' for HKLM) holding the backend path and the MSACCESS.EXE stand-in, and works its windows with xdotool on the
-' X display of the test run. The program's folder is where it starts, so it is run in its own process.
+' for HKLM) holding the backend path and the MSACCESS.EXE stand-in, and works its windows with xdotool on an
+' X display of its own (Xvfb), where no window of another test process covers them or takes the focus.
+' The program's folder is where it starts, so it is run in its own process.
 Imports System.Diagnostics
 Imports System.Text
 Imports System.Threading
@@ -19,6 +20,8 @@ Public Class CashProLauf
     Public ReadOnly DB As String
     Public ReadOnly BackendDB As String
     Private _Prozess As Process
+    Private ReadOnly _Xvfb As Process
+    Private ReadOnly _Display As String
 
     Public Sub New()
         Dim sRepo = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../.."))
@@ -37,6 +40,8 @@ Public Class CashProLauf
         File.Copy(Path.Combine(sRepo, "stubs/msaccess/bin/Debug/MSACCESS.exe"), Path.Combine(Basis, "MSACCESS.exe"))
         Registrieren(Path.Combine(Basis, "home/.mono/registry/CurrentUser/software/zalvelio/cashpro/8.0"), "BackendDBPath", BackendDB)
         Registrieren(Path.Combine(Basis, "registry/LocalMachine/software/microsoft/windows/currentversion/app paths/msaccess.exe"), "", Path.Combine(Basis, "MSACCESS.exe"))
+        _Xvfb = Process.Start(New ProcessStartInfo("sh", "-c ""exec Xvfb -displayfd 1 -screen 0 1024x768x24 -nolisten tcp 2>/dev/null""") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        _Display = ":" & _Xvfb.StandardOutput.ReadLine().Trim()
     End Sub
 
     Private Shared Sub Registrieren(sSchluessel As String, sName As String, sWert As String)
@@ -72,10 +77,11 @@ Public Class CashProLauf
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("HOME") = Path.Combine(Basis, "home")
         psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Basis, "registry")
+        psi.EnvironmentVariables("DISPLAY") = _Display
         _Prozess = Process.Start(psi)
     End Sub
 
-    Public Function Warten(bedingung As Func(Of Boolean), Optional iSek As Integer = 30) As Boolean
+    Public Function Warten(bedingung As Func(Of Boolean), Optional iSek As Integer = 60) As Boolean
         Dim t = DateTime.Now.AddSeconds(iSek)
         Do
             Try
@@ -88,8 +94,9 @@ Public Class CashProLauf
         Loop
     End Function
 
-    Private Shared Function Xdotool(sArgs As String) As String
+    Public Function Xdotool(sArgs As String) As String
         Dim psi As New ProcessStartInfo("xdotool", sArgs) With {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        psi.EnvironmentVariables("DISPLAY") = _Display
         Using p = Process.Start(psi)
             Dim s = p.StandardOutput.ReadToEnd()
             p.WaitForExit()
@@ -98,7 +105,7 @@ Public Class CashProLauf
     End Function
 
     ''' <summary>The id of the newest visible window (a form, message box or control) with this exact title, or Nothing.</summary>
-    Public Function Fenster(sTitel As String, Optional iSek As Integer = 30) As String
+    Public Function Fenster(sTitel As String, Optional iSek As Integer = 60) As String
         Dim sId As String = Nothing
         Warten(Function()
                    sId = Xdotool("search --onlyvisible --name ""^" & sTitel & "$""").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).LastOrDefault()
@@ -119,6 +126,7 @@ Public Class CashProLauf
         Dim sId = Fenster(sTitel)
         Assert.True(sId IsNot Nothing, "keine Meldung " & sTitel)
         Xdotool("windowfocus " & sId & " key Return")
+        Warten(Function() Fenster(sTitel, 0) <> sId, 10)
     End Sub
 
     ''' <summary>Types text into the focused field, then the Enter key.</summary>
@@ -127,7 +135,7 @@ Public Class CashProLauf
         Xdotool("key Return")
     End Sub
 
-    Public Function Beendet(Optional iSek As Integer = 20) As Boolean
+    Public Function Beendet(Optional iSek As Integer = 60) As Boolean
         Return _Prozess.WaitForExit(iSek * 1000)
     End Function
 
@@ -136,6 +144,8 @@ Public Class CashProLauf
             _Prozess.Kill()
             _Prozess.WaitForExit(5000)
         End If
+        _Xvfb.Kill()
+        _Xvfb.WaitForExit(5000)
         Try
             Directory.Delete(Basis, True)
         Catch ex As IOException

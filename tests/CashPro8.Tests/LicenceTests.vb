@@ -1,7 +1,6 @@
 ' The registration and licence screens of CashPro8's start, each run from the program's start (see
 ' CashProLauf) on databases set up for the job, behind the licence checks: the server is never
 ' reached, no key is made; registrations are set up by the program's own offline path.
-Imports System.Diagnostics
 Imports System.Drawing
 Imports System.Windows.Forms
 Imports CashPro8
@@ -21,19 +20,11 @@ Public Class LicenceTests
     ''' <summary>Clicks a point of a window given in its designer's size (for controls without text).</summary>
     Private Shared Sub KlickenBei(lauf As CashProLauf, x As Integer, y As Integer, Optional sTitel As String = "CashPro 8 - Programmstart", Optional iBreite As Integer = 540, Optional iHoehe As Integer = 280)
         Dim sId = lauf.Fenster(sTitel)
-        Dim sGeo = Xdotool("getwindowgeometry --shell " & sId).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Dim sGeo = lauf.Xdotool("getwindowgeometry --shell " & sId).Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
         Dim w = CInt(sGeo.First(Function(s) s.StartsWith("WIDTH=")).Substring(6))
         Dim h = CInt(sGeo.First(Function(s) s.StartsWith("HEIGHT=")).Substring(7))
-        Xdotool("mousemove --window " & sId & " " & (x * w \ iBreite) & " " & (y * h \ iHoehe) & " click 1")
+        lauf.Xdotool("mousemove --window " & sId & " " & (x * w \ iBreite) & " " & (y * h \ iHoehe) & " click 1")
     End Sub
-
-    Private Shared Function Xdotool(sArgs As String) As String
-        Using p = Process.Start(New ProcessStartInfo("xdotool", sArgs) With {.UseShellExecute = False, .RedirectStandardOutput = True})
-            Dim s = p.StandardOutput.ReadToEnd()
-            p.WaitForExit()
-            Return s
-        End Using
-    End Function
 
     ' --- Unregistered PC -----------------------------------------------------------------------
 
@@ -59,7 +50,7 @@ Public Class LicenceTests
             lauf.Klicken("Online-Anmeldung")
             lauf.Bestaetigen("Benutzeraccount")
             KlickenBei(lauf, 300, 115)
-            Xdotool("type --delay 20 kunde1")
+            lauf.Xdotool("type --delay 20 kunde1")
             lauf.Klicken("Online-Anmeldung")
             lauf.Bestaetigen("CashPro-Sicherheitsprogrammierung")
             Assert.NotNull(lauf.Fenster("CashPro - Login"))
@@ -132,6 +123,7 @@ Public Class LicenceTests
             End Using
             Application.DoEvents()
         Finally
+            conDatDaten.Close()
             cSettings.DemoStop = 0
             cSettings.ProgVersion = "0"
             cSettings.ProgArt = "0"
@@ -243,7 +235,7 @@ Public Class LicenceTests
             lauf.Klicken("OK")
             lauf.Bestaetigen("Manuelle Registrierung")
             KlickenBei(lauf, 300, 160)
-            Xdotool("type --delay 20 99999")
+            lauf.Xdotool("type --delay 20 99999")
             lauf.Klicken("OK")
             lauf.Bestaetigen("Registrierungsinformationen")
             lauf.Klicken("Abbruch")

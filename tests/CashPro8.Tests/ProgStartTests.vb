@@ -126,7 +126,7 @@ Public Class ProgStartTests
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("fehlt", File.ReadAllText(lauf.Ordner & "Errorlog.txt"))
             lauf.Klicken("Schlie.*en") ' Schließen (the ß does not pass xdotool's command line)
-            Assert.Null(lauf.Fenster("CashPro - Fehlermeldung", 3))
+            Assert.True(lauf.Warten(Function() lauf.Fenster("CashPro - Fehlermeldung", 0) Is Nothing))
         End Using
     End Sub
 

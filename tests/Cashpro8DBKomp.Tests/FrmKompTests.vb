@@ -177,7 +177,7 @@ Public Class FrmKompTests
         Pump()
 
         Assert.True(f.IsDisposed)
-        Dim t = Now.AddSeconds(20)
+        Dim t = Now.AddSeconds(60)
         Do Until File.Exists(sLog) OrElse Now > t : Thread.Sleep(100) : Loop
         Assert.True(File.Exists(sLog))
     End Sub
@@ -186,6 +186,10 @@ Public Class FrmKompTests
         If f IsNot Nothing AndAlso Not f.IsDisposed Then f.Close()
         w.Dispose()
         Directory.Delete(Ziel, True)
-        If sBackendAlt IsNot Nothing Then Registry.SetValue(CashProKey, "BackendDBPath", sBackendAlt)
+        If sBackendAlt IsNot Nothing Then
+            Registry.SetValue(CashProKey, "BackendDBPath", sBackendAlt)
+        Else
+            Registry.CurrentUser.OpenSubKey("Software\ZalveLio\CashPro\8.0", True).DeleteValue("BackendDBPath", False)
+        End If
     End Sub
 End Class

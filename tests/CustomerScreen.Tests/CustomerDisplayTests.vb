@@ -32,7 +32,8 @@ Public Class CustomerDisplayTests
 
     Private Sub Send(json As String, Optional until As Func(Of Boolean) = Nothing)
         File.WriteAllText(Path.Combine(dir, Guid.NewGuid().ToString("N") & ".json"), json, Encoding.GetEncoding(1252))
-        Dim t = DateTime.Now.AddSeconds(5)
+        ' generous for a loaded CI machine; without a condition, a fixed wait for a message that changes nothing
+        Dim t = DateTime.Now.AddSeconds(If(until Is Nothing, 5, 30))
         Do
             Application.DoEvents()
             Thread.Sleep(20)

@@ -12,11 +12,11 @@ Public Module TestDatenbanken
         End Get
     End Property
 
-    ''' <summary>Creates dbPath from the script of the same file name (e.g. DatLog.accdb.sql), or from the
-    ''' script named by skript, replacing any file there.</summary>
-    Public Sub Anlegen(dbPath As String, Optional skript As String = Nothing)
+    ''' <summary>Creates dbPath from the script of the same file name (e.g. DatLog.accdb.sql), replacing any
+    ''' file there.</summary>
+    Public Sub Anlegen(dbPath As String)
         If File.Exists(dbPath) Then File.Delete(dbPath)
-        Ausfuehren(dbPath, File.ReadAllText(Path.Combine(Skripte, If(skript, Path.GetFileName(dbPath)) & ".sql")))
+        Ausfuehren(dbPath, File.ReadAllText(Path.Combine(Skripte, Path.GetFileName(dbPath) & ".sql")))
     End Sub
 
     ' Runs SQLite statements on a database file with sqlite3 (to set up the state a test needs).

@@ -31,13 +31,15 @@ Public Class TresorDBUpdateTests
         Return Path.Combine(dir, db)
     End Function
 
-    ' Makes the database file if it is missing and runs the statements (separated by ";") on it.
-    Private Function Db(f As String, Optional sql As String = "") As String
+    ' Makes the database file if it is missing and runs the statements (separated by ";") on it; wert binds
+    ' to a placeholder in them.
+    Private Function Db(f As String, Optional sql As String = "", Optional wert As Object = Nothing) As String
         If Not File.Exists(P(f)) Then File.WriteAllBytes(P(f), New Byte() {})
         Using c As New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & P(f))
             c.Open()
             For Each s In sql.Split(";"c).Where(Function(x) x.Trim() <> "")
                 Using cmd As New OleDbCommand(s, c)
+                    If wert IsNot Nothing Then cmd.Parameters.Add(New OleDbParameter("@Wert", wert))
                     cmd.ExecuteNonQuery()
                 End Using
             Next
@@ -317,7 +319,9 @@ Public Class TresorDBUpdateTests
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S4', #2020-01-06#, False, 'K1', #2020-01-06#);" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, KassenID, SaveTime) VALUES ('S2', #2020-01-03#, False, 'K1', #2020-01-03#);" &
               "INSERT INTO tblUmsatz (Umsatz_ID, Rechnungsdatum, DemoDaten, SaveTime) VALUES ('S3', #2020-01-04#, False, #2020-01-04#);" &
-              String.Concat({"D1|1", "S1|10", "S2|20", "S3|7", "S4|9"}.Select(Function(x) "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('" & x.Replace("|", "', ") & ");")) &
+              "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('D1', 1); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S1', 10);" &
+              "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S2', 20); INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S3', 7);" &
+              "INSERT INTO tblUmsatz_Detail (U_ID, GesamtBrutto) VALUES ('S4', 9);" &
               "CREATE TABLE tblUmsatz_ReDetails (U_ID Text(50), LfdID Counter CONSTRAINT PrimaryKey PRIMARY KEY, CONSTRAINT RS FOREIGN KEY (U_ID) REFERENCES tblUmsatz (Umsatz_ID) ON DELETE CASCADE);" &
               "INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S4'); INSERT INTO tblUmsatz_ReDetails (U_ID) VALUES ('S2')")
         Db(U, U2034 & "INSERT INTO tblUmsatz VALUES ('S1', #2020-01-02#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S2', #2020-01-03#, 'K1', Null); INSERT INTO tblUmsatz VALUES ('S5', #2020-01-05#, Null, #2020-01-05#);" &
@@ -346,7 +350,7 @@ Public Class TresorDBUpdateTests
     <Fact>
     Public Sub Update2035_SetztUserIDNurImZeitfenster()
         Db(B, "CREATE TABLE tblTageabschluss (TID Text(25), Tagesdatum Date, UserID Integer); INSERT INTO tblTageabschluss VALUES ('a', #2019-01-01#, 0); INSERT INTO tblTageabschluss VALUES ('b', #2020-01-01#, 0);" &
-              "INSERT INTO tblTageabschluss VALUES ('c', #2020-02-01#, 3); INSERT INTO tblTageabschluss VALUES ('d', #" & Format(Date.Now, "yyyy-MM-dd") & "#, 0)")
+              "INSERT INTO tblTageabschluss VALUES ('c', #2020-02-01#, 3); INSERT INTO tblTageabschluss VALUES ('d', @Heute, 0)", Date.Today)
         Assert.True(upd.Tresor_Update2035(P(B), 7))
         Assert.Equal("a|0;b|7;c|3;d|0", Q(B, "SELECT TID, UserID FROM tblTageabschluss ORDER BY TID"))
     End Sub

@@ -64,23 +64,7 @@ CREATE TABLE tblTagesabschluss (
   TAHash TEXT(255),
   TID TEXT(25),
   Verified TEXT(150),
-  ErstellArt TINYINT,
-  KassenID TEXT(40),
-  TSE_ID INTEGER DEFAULT 0,
-  StammID INTEGER DEFAULT 0,
-  UmsatzFLL CURRENCY DEFAULT 0,
-  TSE_StartTrans DATETIME,
-  ZahleingangFLL CURRENCY DEFAULT 0,
-  TSE_FinishTrans DATETIME,
-  TSE_Signatur TEXT(100),
-  TSE_SignaturCounter INTEGER DEFAULT 0,
-  TSE_TransaktionsNr INTEGER DEFAULT 0,
-  TSE_Error TEXT(200),
-  TSE_ProcessTypeID TINYINT DEFAULT 0,
-  TransaktionstypID TINYINT DEFAULT 0,
-  TSE_ProcessData LONGTEXT,
-  Zeitstempel DATETIME,
-  TAIndex INTEGER PRIMARY KEY AUTOINCREMENT
+  ErstellArt TINYINT
 );
 
 CREATE TABLE tblStammHistorie_Detail (

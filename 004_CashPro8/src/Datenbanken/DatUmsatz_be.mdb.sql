@@ -74,15 +74,11 @@ CREATE TABLE tblTagesumsatz (
   Umsatz_ID TEXT(50) PRIMARY KEY,
   RechnungsNr TEXT(30),
   Rechnungsdatum DATETIME,
-  PCID TEXT(50),
-  UserID INTEGER DEFAULT 0,
   UmBruttoVollMwSt CURRENCY DEFAULT 0,
   UmBruttoRedMwSt CURRENCY DEFAULT 0,
   UmNettoVollMwSt CURRENCY DEFAULT 0,
   UmNettoRedMwSt CURRENCY DEFAULT 0,
-  UmsatzNullMwSt CURRENCY DEFAULT 0,
-  KassenID TEXT(50),
-  Storno TINYINT DEFAULT 0
+  UmsatzNullMwSt CURRENCY DEFAULT 0
 );
 
 CREATE TABLE tblUmsatz_ReDetails (
@@ -106,25 +102,13 @@ CREATE TABLE tblUmsatz_ReDetails (
 );
 
 CREATE TABLE tblOffeneRechnungen (
-  Offene_ID TEXT(50) PRIMARY KEY,
-  RechnungsNr TEXT(30),
-  Kunden_ID INTEGER DEFAULT 0,
-  Rechnungsdatum DATETIME,
-  FaelligDatum DATETIME,
-  Betrag CURRENCY DEFAULT 0
+  Offene_ID TEXT(50) PRIMARY KEY
 );
 
 CREATE TABLE tblOffeneReArtikel (
-  Off_ID TEXT(50),
-  Artikelbezeichnung TEXT(255),
-  Menge DOUBLE DEFAULT 0,
-  GesamtBrutto CURRENCY DEFAULT 0,
-  LfdID INTEGER PRIMARY KEY AUTOINCREMENT
+  Off_ID TEXT(50)
 );
 
 CREATE TABLE tblBezahlteRechnungen (
-  ID_Offen TEXT(50),
-  Zahldatum DATETIME,
-  Betrag CURRENCY DEFAULT 0,
-  LfdID INTEGER PRIMARY KEY AUTOINCREMENT
+  ID_Offen TEXT(50)
 );
