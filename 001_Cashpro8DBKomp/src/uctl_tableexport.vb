@@ -56,9 +56,17 @@ Public Class uctl_tableexport
   Friend Shared Sub CsvSchreiben(ByVal dt As DataTable, ByVal sDatei As String)
 
     Using sw As New StreamWriter(sDatei, False, System.Text.Encoding.UTF8)
-      sw.WriteLine(String.Join(";", dt.Columns.Cast(Of DataColumn).Select(Function(c) CsvFeld(c.ColumnName))))
+      For Each dc As DataColumn In dt.Columns
+        If dc.Ordinal > 0 Then sw.Write(";")
+        sw.Write(CsvFeld(dc.ColumnName))
+      Next
+      sw.WriteLine()
       For Each dr As DataRow In dt.Rows
-        sw.WriteLine(String.Join(";", dr.ItemArray.Select(Function(o) CsvFeld(Convert.ToString(o)))))
+        For Each dc As DataColumn In dt.Columns
+          If dc.Ordinal > 0 Then sw.Write(";")
+          sw.Write(CsvFeld(Convert.ToString(dr(dc))))
+        Next
+        sw.WriteLine()
       Next
     End Using
 

@@ -1,5 +1,5 @@
 ' Stand-in for the VBA functions that the Microsoft Access database engine evaluates inside SQL
-' (Now, Format, Left, Right, InStr, CDate, IsDate, IIf, DateSerial, DateAdd), as SQLite functions.
+' (Now, Format, Left, Right, InStr, CDate, IsDate, IIf, DateSerial, DateAdd) and the & operator, as SQLite functions.
 ' JetSql renames them to jet_...; dates are Access day numbers (OLE Automation dates).
 Imports System.Collections.Generic
 Imports System.Globalization
@@ -111,6 +111,15 @@ Namespace Global.System.Data.OleDb
     Friend Class JetDateSerial : Inherits SqliteFunction
         Public Overrides Function Invoke(args() As Object) As Object
             Return DateAndTime.DateSerial(CInt(args(0)), CInt(args(1)), CInt(args(2))).ToOADate()
+        End Function
+    End Class
+
+    ''' <summary>a & b & ...: a Null operand counts as empty text; Null only when all are Null.</summary>
+    <SqliteFunction(Name:="jet_concat", Arguments:=-1, FuncType:=FunctionType.Scalar)>
+    Friend Class JetConcat : Inherits SqliteFunction
+        Public Overrides Function Invoke(args() As Object) As Object
+            If Array.TrueForAll(args, AddressOf IsNull) Then Return DBNull.Value
+            Return String.Concat(Array.ConvertAll(args, Function(a) If(IsNull(a), "", CStr(a))))
         End Function
     End Class
 

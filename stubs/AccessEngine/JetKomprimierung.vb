@@ -1,8 +1,8 @@
 ' Stand-in for the compaction of the Microsoft Access database engine: JRO.JetEngine (Jet
-' Replication Objects) and DAO DBEngine (Microsoft.Office.Interop.Access.Dao), CompactDatabase
-' only. The database files are SQLite files: the compacted copy is written with SQLite's
-' VACUUM INTO. As with Access, the target must not exist and the source must not be open
-' (its lock file .ldb/.laccdb present).
+' Replication Objects), CompactDatabase only; DAO's DBEngine is stubs/AccessDao. The database
+' files are SQLite files: the compacted copy is written with SQLite's VACUUM INTO. As with
+' Access, the target must not exist and the source must not be open (its lock file .ldb/.laccdb
+' present).
 Imports System.IO
 Imports Mono.Data.Sqlite
 
@@ -36,17 +36,6 @@ Namespace Global.JRO
         Public Sub CompactDatabase(SourceConnection As String, Destconnection As String)
             Global.System.Data.OleDb.JetKomprimierung.Komprimieren(New Global.System.Data.OleDb.OleDbConnection(SourceConnection).DataSource,
                                                                   New Global.System.Data.OleDb.OleDbConnection(Destconnection).DataSource)
-        End Sub
-    End Class
-
-End Namespace
-
-Namespace Global.Microsoft.Office.Interop.Access.Dao
-
-    ''' <summary>Stand-in for DAO DBEngine: CompactDatabase(source file, target file, ...).</summary>
-    Friend Class DBEngine
-        Public Sub CompactDatabase(SrcName As String, DstName As String, Optional DstLocale As Object = Nothing, Optional Options As Object = Nothing, Optional SrcLocale As Object = Nothing)
-            Global.System.Data.OleDb.JetKomprimierung.Komprimieren(SrcName, DstName)
         End Sub
     End Class
 

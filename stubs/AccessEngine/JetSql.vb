@@ -51,9 +51,9 @@ Namespace Global.System.Data.OleDb
             Pair("True/False", AddressOf TrueFalse),
             Pair("Text compared ignoring case", AddressOf TextCompareNoCase),
             Pair("Format patterns as VBA reads them", AddressOf FormatPatterns),
-            Pair("& concatenation", AddressOf Concatenation),
             Pair("VBA functions", AddressOf VbaFunctions),
             Pair("Dates joined into text", AddressOf DateConcatenation),
+            Pair("& concatenation", AddressOf Concatenation),
             Pair("@@IDENTITY", AddressOf Identity),
             Pair("DELETE * / DELETE with a field list", AddressOf DeleteFields),
             Pair("TOP n", AddressOf TopN),
@@ -180,7 +180,11 @@ Namespace Global.System.Data.OleDb
             Return Regex.Replace(s, "\bFalse\b", "0", RegexOptions.IgnoreCase)
         End Function
 
+        ''' <summary>a & b & c as jet_concat(a, b, c): Jet's & takes a Null operand as empty text.</summary>
         Private Function Concatenation(s As String, st As JetStatement) As String
+            Dim operand = "(\w+\s*\((?>[^()]+|\((?<d>)|\)(?<-d>))*(?(d)(?!))\)|" & ColRef & "|\x01\d+\x01|@p\d+|[\d.]+)"
+            s = Regex.Replace(s, operand & "(?:\s*&\s*" & operand & ")+",
+                              Function(m) "jet_concat(" & m.Groups(1).Value & String.Concat(From c As Capture In m.Groups(2).Captures Select ", " & c.Value) & ")")
             Return s.Replace("&", "||")
         End Function
 

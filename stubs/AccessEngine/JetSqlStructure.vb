@@ -188,10 +188,10 @@ Namespace Global.System.Data.OleDb
         ''' <summary>A date joined into text with &amp; is written as Access writes a date, and text set into
         ''' a date column is read as a date.</summary>
         Public Function DateConcatenation(s As String, st As JetStatement) As String
-            If Not s.Contains("||") Then Return s
+            If Not s.Contains("&") Then Return s
             Dim c = st.Owner.Sqlite
             Dim operand = "(?:jet_(?:dateserial|dateadd|cdate|now)\((?:[^()]|\((?:[^()]|\([^()]*\))*\))*\)|" & JetSql.ColRef & "(?![\w\x02(]))"
-            s = Regex.Replace(s, "(?<=\|\|\s*)" & operand & "|" & operand & "(?=\s*\|\|)",
+            s = Regex.Replace(s, "(?<=&\s*)" & operand & "|" & operand & "(?=\s*&)",
                               Function(x) If(x.Value.StartsWith("jet_", StringComparison.OrdinalIgnoreCase) OrElse
                                              JetSchema.IsDateColumn(c, st.Name(Regex.Replace(x.Value, "^.*[.!]", ""))), "jet_datetext(" & x.Value & ")", x.Value), RegexOptions.IgnoreCase)
             Return Regex.Replace(s, "^(\s*UPDATE\s+\S+\s+SET\s+)(" & JetSql.NameTok & ")\s*=\s*(.*?)(\s+WHERE\s.*)?$",

@@ -132,9 +132,9 @@ Public Class LicenceTests
 
     ' --- A second PC where another till is registered ------------------------------------------
 
-    Private Shared Sub ZweiteKasseRegistrieren(lauf As CashProLauf, sKnopf As String)
+    Private Shared Sub ZweiteKasseRegistrieren(lauf As CashProLauf, sKnopf As String, Optional oHistorie As Object = "Kasse 1 in Betrieb genommen." & vbCrLf)
         lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET UserAnmeldung = 1, UserAccountName = 'kunde1'")
-        lauf.Sql(lauf.BackendDB, "INSERT INTO tblOptionen_User (Opt_Id, PCID, KassenNr, KassenID, RegToken, KassWechselHistorie) VALUES (1, 'KASSE1', 1, 'ALTKASSE-1-011126', 'alt', @p0)", "Kasse 1 in Betrieb genommen." & vbCrLf)
+        lauf.Sql(lauf.BackendDB, "INSERT INTO tblOptionen_User (Opt_Id, PCID, KassenNr, KassenID, RegToken, KassWechselHistorie) VALUES (1, 'KASSE1', 1, 'ALTKASSE-1-011126', 'alt', @p0)", oHistorie)
         lauf.Starten()
         lauf.Klicken("Vollversion Aktivieren")
         lauf.Klicken("Online-Anmeldung")
@@ -146,12 +146,15 @@ Public Class LicenceTests
 
     <Fact>
     Public Sub ZweiterPC_AlteKasseUebernehmen_ZiehtIhreZeileAufDiesenPC()
-        Using lauf As New CashProLauf
-            ZweiteKasseRegistrieren(lauf, "Kasse .*bernehmen")
-            Assert.Equal("1|1|ALTKASSE-1-011126", lauf.Sql(lauf.BackendDB, "SELECT COUNT(*) || '|' || PCID || '|' || KassenID FROM tblOptionen_User"))
-            Assert.Contains("PC-Kennung: KASSE1 wurde am", CStr(lauf.Sql(lauf.BackendDB, "SELECT KassWechselHistorie FROM tblOptionen_User")))
-            Assert.NotEqual("alt", lauf.Sql(lauf.BackendDB, "SELECT RegToken FROM tblOptionen_User"))
-        End Using
+        ' The history line is appended to the old text, and to a Null history (a till registered before that column) as well.
+        For Each oHistorie As Object In {"Kasse 1 in Betrieb genommen." & vbCrLf, DBNull.Value}
+            Using lauf As New CashProLauf
+                ZweiteKasseRegistrieren(lauf, "Kasse .*bernehmen", oHistorie)
+                Assert.Equal("1|1|ALTKASSE-1-011126", lauf.Sql(lauf.BackendDB, "SELECT COUNT(*) || '|' || PCID || '|' || KassenID FROM tblOptionen_User"))
+                Assert.Matches("^" & If(IsDBNull(oHistorie), "", "Kasse 1 in Betrieb genommen\.\r\n") & ".*PC-Kennung: KASSE1 wurde am", CStr(lauf.Sql(lauf.BackendDB, "SELECT KassWechselHistorie FROM tblOptionen_User")))
+                Assert.NotEqual("alt", lauf.Sql(lauf.BackendDB, "SELECT RegToken FROM tblOptionen_User"))
+            End Using
+        Next
     End Sub
 
     <Fact>

@@ -55,6 +55,11 @@ Public Class ProgStartTests
 
     ' --- Maintenance ---------------------------------------------------------------------------
 
+    ''' <summary>A lock file entry of another connection (machine and user, 32 bytes each).</summary>
+    Private Shared Function FremderHalter() As Byte()
+        Return Text.Encoding.ASCII.GetBytes("KASSE2".PadRight(32, ChrW(0)) & "kasse".PadRight(32, ChrW(0)))
+    End Function
+
     <Fact>
     Public Sub Wartung_faellig_komprimiertMitDatiertenKopien()
         Using lauf As New CashProLauf
@@ -63,13 +68,23 @@ Public Class ProgStartTests
             Directory.CreateDirectory(sCompare)
             File.WriteAllText(sCompare & "DatDaten_be01112026.mdb", "alt")
             File.SetLastWriteTime(sCompare & "DatDaten_be01112026.mdb", Heute.AddDays(-12))
+            ' free pages that only a compaction gives back; DatUmsatz_Tresor.accdb is held open by another connection
+            For Each sDB In {lauf.DB & "DatLog.accdb", lauf.DB & "DatUmsatz_Tresor.accdb", lauf.Ordner & "cashpro8.accdb"}
+                lauf.Sql(sDB, "CREATE TABLE tmpLuecke AS SELECT randomblob(200000) AS b") : lauf.Sql(sDB, "DROP TABLE tmpLuecke")
+            Next
+            lauf.Sql(lauf.DB & "DatLog.accdb", "INSERT INTO tblLogProtokoll (PCKennung, LogInfo) VALUES ('KASSE1', 'Eintrag')")
+            Dim lTresor = New FileInfo(lauf.DB & "DatUmsatz_Tresor.accdb").Length
+            File.WriteAllBytes(lauf.DB & "DatUmsatz_Tresor.laccdb", FremderHalter())
             lauf.Starten()
             Assert.True(lauf.Warten(Function() lauf.Datum("WartDate") = Heute))
             Dim sTag = Heute.ToString("ddMMyyyy")
-            For Each sKopie In {"DatDaten_be", "DatUmsatz_be", "DatInventur_be"}
-                Assert.True(File.Exists(sCompare & sKopie & sTag & ".mdb"), sKopie)
+            For Each sKopie In {"DatDaten_be.mdb", "DatUmsatz_be.mdb", "DatInventur_be.mdb", "DatUmsatz_Tresor.accdb", "DatLog.accdb"}
+                Assert.True(File.Exists(sCompare & sKopie.Replace(".", sTag & ".")), sKopie)
             Next
             Assert.Equal(1L, lauf.Sql(sCompare & "DatDaten_be" & sTag & ".mdb", "SELECT COUNT(*) FROM tblOptionen"))
+            Assert.True(New FileInfo(lauf.DB & "DatLog.accdb").Length < 100000 AndAlso New FileInfo(lauf.Ordner & "cashpro8.accdb").Length < 100000)
+            Assert.Equal(1L, lauf.Sql(lauf.DB & "DatLog.accdb", "SELECT COUNT(*) FROM tblLogProtokoll WHERE LogInfo = 'Eintrag'"))
+            Assert.Equal(lTresor, New FileInfo(lauf.DB & "DatUmsatz_Tresor.accdb").Length)
             Assert.False(File.Exists(sCompare & "DatDaten_be01112026.mdb"))
             Assert.False(File.Exists(lauf.DB & "CompareLock.txt"))
         End Using
@@ -84,11 +99,7 @@ Public Class ProgStartTests
         End Using
         Using lauf As New CashProLauf
             lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET WartDate = @p0, WartIntervall = 7", Heute.AddDays(-10))
-            ' die Sperrdatei einer anderen Verbindung (Rechner und Benutzer, je 32 Bytes)
-            Dim bHalter(63) As Byte
-            Text.Encoding.ASCII.GetBytes("KASSE2").CopyTo(bHalter, 0)
-            Text.Encoding.ASCII.GetBytes("kasse").CopyTo(bHalter, 32)
-            File.WriteAllBytes(lauf.DB & "DatDaten_be.ldb", bHalter)
+            File.WriteAllBytes(lauf.DB & "DatDaten_be.ldb", FremderHalter())
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("Vollversion Aktivieren"))
             Assert.False(Directory.Exists(lauf.DB & "Backup"))

@@ -81,20 +81,31 @@ Public Class FrmKompTests
 
     <Fact>
     Public Sub Wartung_KomprimiertDatenbanken_SchreibtWartDate()
-        Dim sUmsatz = Path.Combine(Daten, "DatUmsatz_be.mdb")
-        Dim sSicherung = Path.Combine(Daten, "Backup", "Compare", "DatUmsatz_be" & Format(Now, "ddMMyyyy") & ".mdb")
+        Dim sUmsatz = Path.Combine(Daten, "DatUmsatz_be.mdb"), sLog = Path.Combine(Daten, "DatLog.accdb"), sFrontend = Path.Combine(Ordner, "cashpro8.accdb")
+        Dim sSicherungen = {"DatUmsatz_be.mdb", "DatLog.accdb", "DatUmsatz_Tresor.accdb"}.Select(Function(s) Path.Combine(Daten, "Backup", "Compare", s.Replace(".", Format(Now, "ddMMyyyy") & "."))).ToArray()
         Starten()
         Sql(Path.Combine(Daten, "DatDaten_be.mdb"), "UPDATE tblOptionen SET WartDate = NULL")
-        File.Delete(sSicherung)
-        ' free pages that only a compaction gives back
-        Sql(sUmsatz, "CREATE TABLE tmpLuecke AS SELECT randomblob(200000) AS b") : Sql(sUmsatz, "DROP TABLE tmpLuecke")
-        Dim lVorher = New FileInfo(sUmsatz).Length
-
-        f.btnWartung.PerformClick()
-        Pump()
+        Array.ForEach(sSicherungen, AddressOf File.Delete)
+        ' free pages that only a compaction gives back; the Tresor database is held open by another connection
+        For Each sDB In {sUmsatz, sLog, sFrontend, Tresor}
+            Sql(sDB, "CREATE TABLE tmpLuecke AS SELECT randomblob(200000) AS b") : Sql(sDB, "DROP TABLE tmpLuecke")
+        Next
+        Dim sEintrag = Guid.NewGuid().ToString()
+        Sql(sLog, "INSERT INTO tblLogProtokoll (PCKennung, LogInfo) VALUES ('KASSE1', ?)", sEintrag)
+        Dim lVorher = New FileInfo(sUmsatz).Length, lTresor = New FileInfo(Tresor).Length
+        File.WriteAllBytes(Path.ChangeExtension(Tresor, ".laccdb"), Text.Encoding.ASCII.GetBytes("KASSE2".PadRight(32, ChrW(0)) & "kasse".PadRight(32, ChrW(0))))
+        Try
+            f.btnWartung.PerformClick()
+            Pump()
+        Finally
+            File.Delete(Path.ChangeExtension(Tresor, ".laccdb"))
+        End Try
 
         Assert.True(New FileInfo(sUmsatz).Length < lVorher - 100000)
-        Assert.True(File.Exists(sSicherung))
+        Assert.True(New FileInfo(sLog).Length < 100000 AndAlso New FileInfo(sFrontend).Length < 100000)
+        Assert.Equal(1L, Sql(sLog, "SELECT COUNT(*) FROM tblLogProtokoll WHERE LogInfo = ?", sEintrag))
+        Assert.Equal(lTresor, New FileInfo(Tresor).Length)
+        Assert.All(sSicherungen, Sub(s) Assert.True(File.Exists(s), s))
         Assert.Equal(Today.ToOADate(), CDbl(Sql(Path.Combine(Daten, "DatDaten_be.mdb"), "SELECT CAST(WartDate AS REAL) FROM tblOptionen")))
         Assert.False(File.Exists(Path.Combine(Daten, "CompareLock.txt")))
     End Sub
