@@ -10,7 +10,7 @@ Imports Mono.Data.Sqlite
 
 Public Class DBEngine
 
-    Public Sub CompactDatabase(SrcName As String, DstName As String, Optional DstLocale As Object = Nothing, Optional Options As Object = Nothing, Optional SrcLocale As Object = Nothing)
+    Public Sub CompactDatabase(SrcName As String, DstName As String, Optional DstLocale As Object = Nothing, Optional Options As Object = Nothing, Optional Password As Object = Nothing)
         If Path.DirectorySeparatorChar = "/"c Then
             SrcName = SrcName.Replace("\"c, "/"c)
             DstName = DstName.Replace("\"c, "/"c)
