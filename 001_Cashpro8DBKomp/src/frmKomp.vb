@@ -12,6 +12,7 @@ Public Class frmKomp
         Dim rect As New Rectangle(Me.pMaster.Left, Me.pMaster.Top, Me.pMaster.ClientRectangle.Width, Me.pMaster.ClientRectangle.Height)
         Dim brush As New System.Drawing.Drawing2D.LinearGradientBrush(rect, Color.White, Color.LightGray, Drawing2D.LinearGradientMode.Vertical)
         e.Graphics.FillRectangle(brush, rect)
+        brush.Dispose()
     End Sub
 #End Region
 
@@ -28,6 +29,9 @@ Public Class frmKomp
 
     Private Sub BtnWartung_Click(sender As Object, e As EventArgs) Handles btnWartung.Click
         Try
+            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
+                alt.Dispose()
+            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New uctl_comparedb())
             pMaster.Visible = True
@@ -38,6 +42,9 @@ Public Class frmKomp
 
     Private Sub BtnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
         Try
+            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
+                alt.Dispose()
+            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New uctl_tableexport())
             pMaster.Visible = True
@@ -48,6 +55,9 @@ Public Class frmKomp
 
     Private Sub BtnExportPruef_Click(sender As Object, e As EventArgs) Handles btnExportPruef.Click
         Try
+            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
+                alt.Dispose()
+            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New Uctl_exportpruef())
             pMaster.Visible = True

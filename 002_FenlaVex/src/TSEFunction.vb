@@ -106,7 +106,7 @@ Public Class TSEFunction
     ''' under the string keys "1", "2", ... in device order.
     ''' </summary>
     Public colOpenTransaction As New Collection
-    Private allocated As New List(Of StringBuilder)
+    Private allocated As New List(Of String)
 
 #End Region
 #Region "TSEProperty-Decrleration"
@@ -414,7 +414,7 @@ Public Class TSEFunction
                 ' sCertificate keeps whatever the caller passed in.
                 sCertificate = TSE_CertificattoBase64(iRefOpenTransactCount)
             ElseIf iPinState = 15 Then
-                TSE_Initialisieren(sAdmin, sTimeAdmin)
+                If Not TSE_Initialisieren(sAdmin, sTimeAdmin) Then Exit Function
 
                 If Not TSE_CheckInitialisiert(
                    sTimeAdmin,
@@ -437,7 +437,7 @@ Public Class TSEFunction
                 End If
                 sCertificate = TSE_CertificattoBase64(iRefOpenTransactCount)
             ElseIf iPinState = 5 Then
-                TSE_InitialonlyPIN(sAdmin, sTimeAdmin)
+                If Not TSE_InitialonlyPIN(sAdmin, sTimeAdmin) Then Exit Function
 
             Else
                 Exit Function
@@ -1341,7 +1341,6 @@ Public Class TSEFunction
             TSELogWritetoFile("Admin-LogOut:", lRetLO.ToString)
 
             TSELogWritetoFile("End Mapping:", "")
-            TSEMapping = True
         Catch ex As Exception
             MsgBox(Err.Description,
                   MsgBoxStyle.Critical,
@@ -1680,18 +1679,18 @@ Public Class TSEFunction
 
             ' The source is closed before it is deleted, because Windows will not delete a file
             ' that is still open. The .gz file sits next to it with the same name.
-            Dim sourceFile As FileStream = File.OpenRead(currentFile)
+            Using sourceFile As FileStream = File.OpenRead(currentFile)
 
-            Using destinationFile As FileStream = File.Create(currentFile & ".gz")
-                Using output As New GZipStream(destinationFile,
-                 CompressionMode.Compress)
+                Using destinationFile As FileStream = File.Create(currentFile & ".gz")
+                    Using output As New GZipStream(destinationFile,
+                     CompressionMode.Compress)
 
-                    sourceFile.CopyTo(output)
+                        sourceFile.CopyTo(output)
+
+                    End Using
 
                 End Using
-
             End Using
-            sourceFile.Close()
 
 
             If File.Exists(currentFile) Then
@@ -1745,12 +1744,13 @@ Public Class TSEFunction
         Dim rndGen As New Random()
         Dim result As New StringBuilder()
         Do
+            result.Clear()
             For i As Integer = 1 To 8
                 Dim index As Integer = rndGen.Next(0, chars.Length)
                 result.Append(chars.Substring(index, 1))
             Next
-        Loop While allocated.Contains(result)
-        allocated.Add(result)
+        Loop While allocated.Contains(result.ToString())
+        allocated.Add(result.ToString())
         Return result.ToString()
     End Function
 

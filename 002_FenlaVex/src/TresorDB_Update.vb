@@ -313,6 +313,8 @@ Public Class TresorDB_Update
 
         Catch ex As Exception
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler in - Tresor_Update2013")
+        Finally
+            myConn.Close()
         End Try
         Return Ergebnis
     End Function
@@ -1812,6 +1814,7 @@ Public Class TresorDB_Update
                 ' returns False at once, with no message, and the rebuilt tables stay in place.
                 If lCountAfterIns_Umsatz <> lCountBeforeDelete_Umsatz Or _
                     lCountAfterIns_Detail <> lCountBeforeDelete_Detail Then
+                    myConn.Close()
                     GoTo FunctionError
                 End If
 
@@ -2326,7 +2329,7 @@ FunctionError:
 
                 ' A remaining difference ends the step with False and no message. The rebuilt
                 ' tables and the snapshots in sTempDatabase stay as they are.
-                If lBruttoTmpDetail <> lBruttoOpen Then GoTo FunctionError
+                If lBruttoTmpDetail <> lBruttoOpen Then myConn.Close() : myConn_Datum.Close() : GoTo FunctionError
 
                 ' Empty SaveTime values become the invoice day plus the sale time plus two
                 ' seconds. Example: Umsatzzeit 10:15:00 gives 10:15:02 on that invoice day.
@@ -2746,6 +2749,7 @@ FunctionError:
 
             myCmd.CommandText = "ALTER TABLE tblUmsatz DROP COLUMN UmNettoRedMwSt;"
             myCmd.ExecuteNonQuery()
+            myConn.Close()
 
             'tblLogTSE anlegen
             Dim MyDBLogPath = IO.Path.GetDirectoryName(sBackendPath)
@@ -2863,6 +2867,7 @@ FunctionError:
 
             myCmd.CommandText = "CREATE INDEX KassenID ON tblLogTSEOut (KassenID);"
             myCmd.ExecuteNonQuery()
+            myConn.Close()
 
             ''tblTageabschluss erweitern
             myConn = New OleDbConnection("Provider=Microsoft.ACE.OLEDB.12.0;Data Source=" & sBackendPath & ";Jet OLEDB:Database Password=" & My.Settings.TresorPassword & "")

@@ -470,7 +470,7 @@ Public Class TresorLog
     Public Function GetOpenTransaktionNo(ByVal lTransactNo As Integer) As Boolean
         GetOpenTransaktionNo = False
         Dim sSql As String
-        Dim cmdLogReader As OleDbDataReader
+        Dim cmdLogReader As OleDbDataReader = Nothing
         Dim daLogRead As OleDbDataAdapter
 
         sSql = Nothing
@@ -502,8 +502,8 @@ Public Class TresorLog
                         End If
                         bProcessTypeID_ = CByte(cmdLogReader("ProcessTypeID"))
                         bTransaktionsTypID_ = CByte(cmdLogReader("TransaktionsTypID"))
-                        ProgFunktionValue_ = cmdLogReader("ProgFunction")
-                        LogInfoValue_ = cmdLogReader("LogInfo")
+                        ProgFunktionValue_ = If(IsDBNull(cmdLogReader("ProgFunction")), Nothing, cmdLogReader("ProgFunction"))
+                        LogInfoValue_ = If(IsDBNull(cmdLogReader("LogInfo")), Nothing, cmdLogReader("LogInfo"))
                     Else
                         dStartTrans_ = Date.MinValue
                         bProcessTypeID_ = 0
@@ -518,6 +518,8 @@ Public Class TresorLog
             Exit Function
         Catch ex As Exception
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler in - GetOpenTransaktionNo")
+        Finally
+            If cmdLogReader IsNot Nothing Then cmdLogReader.Close()
         End Try
     End Function
 

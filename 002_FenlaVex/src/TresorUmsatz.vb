@@ -954,8 +954,8 @@ Public Class TresorUmsatz
             If colUmsatzStamm.Count > 0 Then
                 'Beleg
                 'Umsatz inclusive Steuern z.Z. Mehrwertsteuer
-                sTSE_Beleg = "Beleg^"
                 For Each tr As InitUmsatzClass In colUmsatzStamm
+                    sTSE_Beleg = "Beleg^"
                     'Steuerliche Daten inclusive
                     If tr.iUmBruttoVollMwSt = 0 Then
                         sTSE_Beleg = sTSE_Beleg & "0.00"
@@ -997,8 +997,8 @@ Public Class TresorUmsatz
                         sTSEZahlungswerte = cGesamtBetrag.ToString("#0.00") & ":" & iTSE_Zahlungsart
                     End If
                 Next
-                ' Each pass replaces sTSEZahlungswerte, so only the payment value of the last
-                ' header ends up in the string.
+                ' Each pass starts sTSE_Beleg anew and replaces sTSEZahlungswerte, so only the
+                ' amounts and the payment value of the last header end up in the string.
                 sTSE_Beleg = sTSE_Beleg & "^"
                 OutZahlung = sTSE_Beleg
                 OutZahlung = OutZahlung & Replace(sTSEZahlungswerte, ",", ".")
@@ -2406,6 +2406,8 @@ Public Class TresorUmsatz
             Relationships_TresorReNew = True
         Catch ex As Exception
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler in - colUmsatzReInfo_Read")
+        Finally
+            BeConnection.Close()
         End Try
     End Function
     Public Property CashProProgVersion As String

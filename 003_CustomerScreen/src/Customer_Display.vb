@@ -8,6 +8,7 @@ Partial Public Class Customer_Display
     Private Const userRoot As String = "HKEY_CURRENT_USER"
     Private Const subkey As String = "Software"
     Private Const keyName As String = userRoot & "\" & subkey & "\ZalveLio\CashPro\8.0\CustomerScreen"
+    Private sLastFile As String, sLastJson As String
     Public Enum WelcomeText
         Begruessung = 1
         NachKauf = 2
@@ -28,7 +29,7 @@ Partial Public Class Customer_Display
 
     ''' <summary>
     ''' The watcher has SynchronizingObject set to the form, so this handler runs on the UI thread.
-    ''' One write can raise several Changed events, and each one replays the message.
+    ''' One write can raise several Changed events; InputParsen takes the same file with the same text only once.
     ''' </summary>
     Private Sub FileSystemWatcher_Changed(ByVal sender As System.Object, ByVal e As System.IO.FileSystemEventArgs) Handles FileSystemWatcher.Changed
         Try
@@ -56,10 +57,10 @@ Partial Public Class Customer_Display
                 Me.FormBorderStyle = FormBorderStyle.FixedDialog
             Else
                 Dim myScreen As Screen = Nothing
-                ' At least two screens are needed. The form moves to the second entry in
-                ' AllScreens, which need not be the primary screen.
+                ' At least two screens are needed. The form moves to the first screen in
+                ' AllScreens that is not the primary screen.
                 If Screen.AllScreens.GetUpperBound(0) > 0 Then
-                    myScreen = Screen.AllScreens(1)
+                    myScreen = Screen.AllScreens.FirstOrDefault(Function(s) Not s.Primary)
                 End If
 
                 If myScreen IsNot Nothing Then
@@ -286,6 +287,7 @@ Partial Public Class Customer_Display
             RefreshTotalSum()
             Me.PanelMain.Visible = True
             Me.DGView.Visible = True
+            FooterLabel_Visible(True)
             ' Clearing the basket also closes an open payment form and puts the greeting back.
             If Me.ActiveMdiChild Is Nothing = False Then
                 Me.ActiveMdiChild.Close()
@@ -388,6 +390,8 @@ Partial Public Class Customer_Display
                 ' The file name is relative, so it resolves against the current working directory.
                 ' Each QR code overwrites the one before.
                 cBitmap.Save("qrimage.jpg")
+                cBitmap.Dispose()
+                cImage.Dispose()
 
                 PicBox.ImageLocation = "qrimage.jpg"
 
@@ -424,6 +428,11 @@ Partial Public Class Customer_Display
             Dim rJSON As New StreamReader(sFilename, System.Text.Encoding.GetEncoding(1252))
             Dim sJsonString As String = rJSON.ReadToEnd
             rJSON.Close()
+            If sFilename = sLastFile AndAlso sJsonString = sLastJson Then
+                Exit Sub
+            End If
+            sLastFile = sFilename
+            sLastJson = sJsonString
 
             ' The result is a dictionary read late-bound by key. A missing key throws, the whole
             ' message is dropped, and the catch below shows the stack trace.
@@ -484,8 +493,8 @@ Partial Public Class Customer_Display
                 Case 3
                     DataGridRow_Delete(nRow)
                 Case 4
-                    BackgroundImage_Show(True)
                     DataGrid_Clear()
+                    BackgroundImage_Show(True)
                 Case 5
                     CashRefund(cTotal, sPaymenttype, cGet)
                 Case 6

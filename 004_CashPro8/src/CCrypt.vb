@@ -22,9 +22,10 @@ Public Class CCrypt
         AES.KeySize = AESKeySize ' AES128, AES256
         AES.BlockSize = 128 ' CBC-AES128
         AES.Key = rfc2898.GetBytes(AES.KeySize \ 8)
-        AES.IV = rfc2898.GetBytes(AES.BlockSize \ 8)
+        AES.GenerateIV() ' a new IV for each value, stored before the encrypted bytes
 
         Dim memStream As New MemoryStream
+        memStream.Write(AES.IV, 0, AES.IV.Length)
         Dim encryptStream As New CryptoStream(memStream, AES.CreateEncryptor, CryptoStreamMode.Write)
 
         ' AES encryption
@@ -46,15 +47,16 @@ Public Class CCrypt
         AES.KeySize = AESKeySize ' AES128, AES256
         AES.BlockSize = 128 ' CBC-AES128
         AES.Key = rfc2898.GetBytes(AES.KeySize \ 8)
-        AES.IV = rfc2898.GetBytes(AES.BlockSize \ 8)
 
         Dim memStream As New MemoryStream
-        Dim decryptStream As New CryptoStream(memStream, AES.CreateDecryptor, CryptoStreamMode.Write)
+        Dim decryptStream As CryptoStream
 
         Try
             ' AES decryption
             Dim encryptedBytes As Byte() = Convert.FromBase64String(EncryptedString)
-            decryptStream.Write(encryptedBytes, 0, encryptedBytes.Length)
+            AES.IV = encryptedBytes.Take(AES.BlockSize \ 8).ToArray()
+            decryptStream = New CryptoStream(memStream, AES.CreateDecryptor, CryptoStreamMode.Write)
+            decryptStream.Write(encryptedBytes, AES.IV.Length, encryptedBytes.Length - AES.IV.Length)
             decryptStream.FlushFinalBlock()
             decryptStream.Close()
 

@@ -14,7 +14,9 @@ Public Class ClsTimer
     End Sub
 
     Private Sub TimerStarten()
+        RemoveHandler myTimer.Tick, AddressOf TimerEventProcessor
         AddHandler myTimer.Tick, AddressOf TimerEventProcessor
+        exitFlag = False
         Try
             myTimer.Interval = 1000
             myTimer.Start()
@@ -30,7 +32,10 @@ Public Class ClsTimer
 
     Public Sub AccessGestartet()
         For Each pp As Process In Process.GetProcesses
-            TimerStarten()
+            If UCase(pp.ProcessName) = "MSACCESS" Then
+                TimerStarten()
+                Exit For
+            End If
         Next
     End Sub
 

@@ -561,7 +561,11 @@ Public Class ClsUpdate
             updateCommand.ExecuteNonQuery()
             Dim updateReader As OleDbDataReader = updateCommand.ExecuteReader()
             While updateReader.Read
-                dtUpdate = CDate(updateReader("Update_Date"))
+                If Not System.DBNull.Value.Equals(updateReader("Update_Date")) Then
+                    dtUpdate = CDate(updateReader("Update_Date"))
+                Else
+                    dtUpdate = Date.Now
+                End If
             End While
             updateReader.Close()
             sSql_CmdText = "SELECT TOP 1 tblUpdateHistorie.UpdateVersFileDateTime FROM tblUpdateHistorie WHERE (((tblUpdateHistorie.PCID)=@PCName)) ORDER BY tblUpdateHistorie.UpdateVersFileDateTime DESC;"
@@ -683,6 +687,7 @@ Public Class ClsUpdate
                     Exit While
                 End While
             End If
+            UpdateReader.Close()
         Catch ex As Exception
             Call Fehlerbehandlung(Now, ex.Message & vbNewLine & ex.StackTrace)
         End Try

@@ -63,7 +63,7 @@ Public Class clsProgStart
             If DatDatenCon_Open(strdbpath) = False Then Exit Sub
             Dim cmd As New OleDb.OleDbCommand("Update tblOptionen SET BackupDate = @NewDatum", conDatDaten)
             cmd.Parameters.Add("@NewDatum", OleDb.OleDbType.Date)
-            cmd.Parameters("@NewDatum").Value = Format(Now, "d/MM/yyyy")
+            cmd.Parameters("@NewDatum").Value = Now.Date
             cmd.ExecuteNonQuery()
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message + vbCrLf + ex.StackTrace)
@@ -251,6 +251,7 @@ Public Class clsProgStart
             End If
 
         Catch ex0 As FileNotFoundException
+            isOK = True
         Catch ex1 As FileLoadException
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message + vbCrLf + ex.StackTrace)

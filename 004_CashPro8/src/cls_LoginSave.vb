@@ -52,6 +52,7 @@ Public Class cls_LoginSave
 
             conT_Netz.Close()
         Catch ex As Exception
+            conT_Netz.Close()
             Fehlerbehandlung(Now, ex.Message & vbCrLf & ex.StackTrace)
         End Try
 

@@ -1,13 +1,13 @@
 Module modAccessVersionen
     ''' <summary>
     ''' Reads the MSACCESS.EXE path from App Paths and maps the file's major version to a product
-    ''' name. Returns the path, or "Fehler" when the key is missing, in which case the ByRef
+    ''' name. Returns the path, or "Fehler" when the key is missing or names no file, in which case the ByRef
     ''' arguments stay unchanged.
     ''' </summary>
     Public Function GetMSAccessInformation(ByRef VersionsNumber As Integer, ByRef VersionsString As String, ByRef MSAccessPath As String) As String
         Dim strMsAccess As String = String.Empty
         Using myKey As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\Microsoft\Windows\CurrentVersion\App Paths\MSACCESS.EXE", False)
-            If Not myKey Is Nothing Then
+            If Not myKey Is Nothing AndAlso IO.File.Exists(myKey.GetValue("")) Then
                 strMsAccess = myKey.GetValue("")
 
                 VersionsNumber = Diagnostics.FileVersionInfo.GetVersionInfo(strMsAccess).FileMajorPart.ToString

@@ -17,7 +17,7 @@ Module modAllgemein
 
     End Function
 
-    Public Sub DateinameZerlegen(ByVal PfadName As String, ByVal Pfad As String, ByVal Name As String)
+    Public Sub DateinameZerlegen(ByVal PfadName As String, ByRef Pfad As String, ByRef Name As String)
 
         Dim i As Integer, iTreffer As Integer
 
@@ -200,6 +200,8 @@ ErrorHandler:
         Dim myStreamReader As System.IO.StreamReader = myProcess.StandardOutput
         ' The whole output is read before parsing begins.
         sResult = myStreamReader.ReadToEnd()
+        myProcess.WaitForExit()
+        myProcess.Close()
 
 
         Try
@@ -274,7 +276,7 @@ ErrorHandler:
 
                     For Each p As Process In Process.GetProcessesByName("explorer")
 
-                        If (p.MainWindowTitle.EndsWith(Convert.ToString("(") + drive + ":)", StringComparison.CurrentCultureIgnoreCase)) Then p.Kill() 'End explorer task of drive (X:)
+                        If (p.MainWindowTitle.EndsWith(Convert.ToString("(") + drive + ")", StringComparison.CurrentCultureIgnoreCase)) Then p.Kill() 'End explorer task of drive (X:)
 
                     Next
 

@@ -87,8 +87,8 @@ Public Class uctl_backup
       ' txtStatus_TextChanged turns that text into the bar value.
       lResult = sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
       oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
-      ' Only this first result decides whether the other files are added. Their results are not
-      ' checked.
+      ' Only this first result decides whether the other files are added. A later file that
+      ' cannot be added is logged as a failure, and the archive then counts as damaged.
       If lResult < 0 Then
         MsgBox("Fehler beim Erstellen des Zip-Files!", MsgBoxStyle.Critical)
         oWriter.WriteLine("Fehler beim Erstellen des Zip-Files!" & vbNewLine)
@@ -102,13 +102,13 @@ Public Class uctl_backup
         Me.lblStatus.Refresh()
         ' The bar is reset before each file, so it shows progress per file.
         Me.ProgressBar1.Value = 0
-        sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
+        If sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32) < 0 Then lblStatus.Text = "Fehler beim Sichern von " & sZipFile & "!" : lResult = -1
         oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
         sZipFile = sDBPath & "DatInventur_be.mdb"
         lblStatus.Text = "DatInventur_be.mdb wird gesichert..."
         Me.lblStatus.Refresh()
         Me.ProgressBar1.Value = 0
-        sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
+        If sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32) < 0 Then lblStatus.Text = "Fehler beim Sichern von " & sZipFile & "!" : lResult = -1
         oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
         'Tresor_Umsatz Backup
         sZipFile = sDBPath & "DatUmsatz_Tresor.accdb"
@@ -116,7 +116,7 @@ Public Class uctl_backup
           lblStatus.Text = "DatUmsatz_Tresor.accdb wird gesichert..."
           Me.lblStatus.Refresh()
           Me.ProgressBar1.Value = 0
-          sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
+          If sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32) < 0 Then lblStatus.Text = "Fehler beim Sichern von " & sZipFile & "!" : lResult = -1
           oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
         End If
         'Wenn eine Log-Database exisitiert immer sichern
@@ -127,7 +127,7 @@ Public Class uctl_backup
           Me.ProgressBar1.Value = 0
           ' Once DatLog.accdb exists, the wildcard adds every file starting with DatLog.
           sZipFile = sDBPath & "DatLog*"
-          sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
+          If sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32) < 0 Then lblStatus.Text = "Fehler beim Sichern von " & sZipFile & "!" : lResult = -1
           oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
         End If
         'DatUmsatz_Archiv
@@ -136,7 +136,7 @@ Public Class uctl_backup
           lblStatus.Text = "DatUmsatz_Archiv.accdb wird gesichert..."
           Me.lblStatus.Refresh()
           Me.ProgressBar1.Value = 0
-          sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32)
+          If sevZIP_ZipAddFileEx(TmpZipFile, sZipFile, sPassWord, iEncrypt, txtStatus.Handle.ToInt32) < 0 Then lblStatus.Text = "Fehler beim Sichern von " & sZipFile & "!" : lResult = -1
           oWriter.WriteLine(lblStatus.Text & " (" & TmpZipFile & ")")
         End If
         '-------------------------------------
@@ -154,7 +154,7 @@ Public Class uctl_backup
         End If
         '-------------------------------------
         'Zipfile checken!
-        lResult = sevZIP_CheckZipFile(TmpZipFile, My.Settings.ZipPasswort)
+        If lResult >= 0 Then lResult = sevZIP_CheckZipFile(TmpZipFile, My.Settings.ZipPasswort)
         ' Any nonzero result counts as damaged. The tmp archive is then kept.
         If lResult <> 0 Then
           MsgBox("ZIP-File ist Defekt!!!", MsgBoxStyle.Critical, "Datensicherung")
@@ -167,7 +167,7 @@ Public Class uctl_backup
           BackupSize = CInt(BytesToMegabytes(filesize))
           lblStatus.Text = "ZIP-File erstellt und in Ordnung..."
           sDecSep = System.Globalization.CultureInfo.CurrentCulture.NumberFormat.CurrencyDecimalSeparator
-          oWriter.WriteLine(lblStatus.Text & " / Dateigröße: " & BackupSize & " MB (" & Format(filesize, "##" & sDecSep & "##0") & " Bytes) ---> " & Now)
+          oWriter.WriteLine(lblStatus.Text & " / Dateigröße: " & BackupSize & " MB (" & Format(filesize, "##,##0") & " Bytes) ---> " & Now)
           Me.lblStatus.Refresh()
           'Delete temp file
           If File.Exists(sDeleteFile) Then
@@ -185,6 +185,7 @@ Public Class uctl_backup
     Catch ex As Exception
       Fehlerbehandlung(Now, ex.Message & "-" & ex.StackTrace & vbNewLine & vbNewLine)
     Finally
+      If oWriter IsNot Nothing Then oWriter.Close()
       BackupLock_Delete(sLockFile)
     End Try
   End Sub

@@ -88,6 +88,7 @@ Public Class uctl_comparedb
         'Test ob die Datei schon gesichert wurde
         If Not File.Exists(sBackupPath & "DatUmsatz_Tresor" & sDatumtext & ".accdb") Then
           FileCopy(DatPath & "DatUmsatz_Tresor.accdb", sBackupPath & "DatUmsatz_Tresor" & sDatumtext & ".accdb")
+          File.SetLastWriteTime(sBackupPath & "DatUmsatz_Tresor" & sDatumtext & ".accdb", Now) ' the copy's own date, which the pruning below goes by
         End If
 
         If CompactDatabase_AccDB(DatPath & "DatUmsatz_Tresor.accdb", DatPath & "komp_DatUmsatz_Tresor.accdb", 1) = True Then
@@ -109,6 +110,7 @@ Public Class uctl_comparedb
         'Test ob die Datei schon gesichert wurde
         If Not File.Exists(sBackupPath & "DatLog" & sDatumtext & ".accdb") Then
           FileCopy(DatPath & "DatLog.accdb", sBackupPath & "DatLog" & sDatumtext & ".accdb")
+          File.SetLastWriteTime(sBackupPath & "DatLog" & sDatumtext & ".accdb", Now)
         End If
 
         If CompactDatabase_AccDB(DatPath & "DatLog.accdb", DatPath & "komp_DatLog.accdb", 1) = True Then
@@ -123,7 +125,8 @@ Public Class uctl_comparedb
       lblStatus.Refresh()
       If File.Exists(GetPath() & "Datenbanken\komp_DatTemp_be.mdb") Then
         My.Computer.FileSystem.DeleteFile(GetPath() & "Datenbanken\komp_DatTemp_be.mdb")
-      ElseIf File.Exists(GetPath() & "komp_DatTemp_be.mdb") Then
+      End If
+      If File.Exists(GetPath() & "komp_DatTemp_be.mdb") Then
         My.Computer.FileSystem.DeleteFile(GetPath() & "komp_DatTemp_be.mdb")
       End If
 
@@ -152,6 +155,7 @@ Public Class uctl_comparedb
       If Not File.Exists(sBackupPath & "DatDaten_be" & sDatumtext & ".mdb") Then
         ' The .mdb backups are not gated by AccDBKomprimierung, so they are copied on every run.
         FileCopy(DatPath & "DatDaten_be.mdb", sBackupPath & "DatDaten_be" & sDatumtext & ".mdb")
+        File.SetLastWriteTime(sBackupPath & "DatDaten_be" & sDatumtext & ".mdb", Now)
       End If
 
       If CompactDatabase(DatPath & "DatDaten_be.mdb", DatPath & "komp_DatDaten_be.mdb") = True Then
@@ -168,6 +172,7 @@ Public Class uctl_comparedb
       'Test ob die Datei schon gesichert wurde
       If Not File.Exists(sBackupPath & "DatUmsatz_be" & sDatumtext & ".mdb") Then
         FileCopy(DatPath & "DatUmsatz_be.mdb", sBackupPath & "DatUmsatz_be" & sDatumtext & ".mdb")
+        File.SetLastWriteTime(sBackupPath & "DatUmsatz_be" & sDatumtext & ".mdb", Now)
       End If
 
       If CompactDatabase(DatPath & "DatUmsatz_be.mdb", DatPath & "komp_DatUmsatz_be.mdb") = True Then
@@ -184,6 +189,7 @@ Public Class uctl_comparedb
       'Test ob die Datei schon gesichert wurde
       If Not File.Exists(sBackupPath & "DatInventur_be" & sDatumtext & ".mdb") Then
         FileCopy(DatPath & "DatInventur_be.mdb", sBackupPath & "DatInventur_be" & sDatumtext & ".mdb")
+        File.SetLastWriteTime(sBackupPath & "DatInventur_be" & sDatumtext & ".mdb", Now)
       End If
 
       If CompactDatabase(DatPath & "DatInventur_be.mdb", DatPath & "komp_DatInventur_be.mdb") = True Then
@@ -201,7 +207,7 @@ Public Class uctl_comparedb
              conDatDaten)
 
       DCmd.Parameters.Add("@NewDatum", OleDb.OleDbType.Date)
-      DCmd.Parameters("@NewDatum").Value = Format(Now, "d/MM/yyyy")
+      DCmd.Parameters("@NewDatum").Value = Now.Date
       DCmd.ExecuteNonQuery()
 
       ' Pruning runs only after the maintenance date has been stored.

@@ -71,9 +71,9 @@ Public Class CashProLauf
         File.WriteAllText(DB & "StartLocked.txt", sUser.PadRight(40) & dZeit.ToString("dd.MM.yyyy HH:mm:ss").PadRight(40) & vbCrLf, New UTF8Encoding(True))
     End Sub
 
-    Public Sub Starten()
+    Public Sub Starten(Optional sLang As String = "de_DE.UTF-8")
         Dim psi As New ProcessStartInfo("mono", """" & Ordner & "CashPro8.exe""") With {.UseShellExecute = False, .WorkingDirectory = Ordner}
-        psi.EnvironmentVariables("LANG") = "de_DE.UTF-8"
+        psi.EnvironmentVariables("LANG") = sLang
         psi.EnvironmentVariables("MONO_IOMAP") = "all"
         psi.EnvironmentVariables("HOME") = Path.Combine(Basis, "home")
         psi.EnvironmentVariables("MONO_REGISTRY_PATH") = Path.Combine(Basis, "registry")

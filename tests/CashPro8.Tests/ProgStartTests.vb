@@ -75,6 +75,7 @@ Public Class ProgStartTests
             lauf.Sql(lauf.DB & "DatLog.accdb", "INSERT INTO tblLogProtokoll (PCKennung, LogInfo) VALUES ('KASSE1', 'Eintrag')")
             Dim lTresor = New FileInfo(lauf.DB & "DatUmsatz_Tresor.accdb").Length
             File.WriteAllBytes(lauf.DB & "DatUmsatz_Tresor.laccdb", FremderHalter())
+            File.SetLastWriteTime(lauf.DB & "DatInventur_be.mdb", Heute.AddDays(-20)) ' today's copy is kept all the same
             lauf.Starten()
             Assert.True(lauf.Warten(Function() lauf.Datum("WartDate") = Heute))
             Dim sTag = Heute.ToString("ddMMyyyy")
@@ -126,6 +127,30 @@ Public Class ProgStartTests
             End Using
             Assert.Contains("ZIP-File erstellt und in Ordnung", File.ReadAllText(sSicherung & "/BackupLog.txt"))
             Assert.False(File.Exists(lauf.Ordner & "tmp/Sicherung_" & Heute.ToString("dd") & ".zip"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Datensicherung_FehlendeDatenbankOderKopierfehler_stehenImLog()
+        Using lauf As New CashProLauf
+            Dim sSicherung = lauf.Basis & "/Sicherung"
+            Directory.CreateDirectory(sSicherung)
+            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
+            File.Delete(lauf.DB & "DatInventur_be.mdb")
+            lauf.Starten("en_US.UTF-8") ' month first
+            lauf.Bestaetigen("Datensicherung")
+            Assert.True(lauf.Warten(Function() lauf.Datum("BackupDate") = Heute))
+            Dim sLog = File.ReadAllText(sSicherung & "/BackupLog.txt")
+            Assert.Contains("Fehler beim Sichern von", sLog)
+            Assert.DoesNotContain("in Ordnung", sLog)
+        End Using
+        Using lauf As New CashProLauf
+            Dim sSicherung = lauf.Basis & "/Sicherung"
+            Directory.CreateDirectory(sSicherung & "/Sicherung_" & Heute.ToString("dd") & ".zip") ' the copy out of tmp fails
+            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
+            lauf.Starten()
+            Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
+            Assert.Contains("DatUmsatz_Archiv.accdb wird gesichert", File.ReadAllText(sSicherung & "/BackupLog.txt"))
         End Using
     End Sub
 

@@ -115,8 +115,10 @@ Public Class FrmKompTests
         Sql(Tresor, "DELETE FROM tblUmsatz")
         Sql(Tresor, "INSERT INTO tblUmsatz (Umsatz_ID, Bon_ReNr, Rechnungsdatum) VALUES ('U1', '58-25-1', ?), ('U2', 'mit; Semikolon', ?)", #3/10/2025#, #3/11/2025#)
         Starten()
+        Dim wartung = f.pMaster.Controls(0)
         f.btnExport.PerformClick()
         Dim ctl = DirectCast(f.pMaster.Controls(0), uctl_tableexport)
+        Assert.True(wartung.IsDisposed)
 
         ctl.TabellenExport(Ziel)
 

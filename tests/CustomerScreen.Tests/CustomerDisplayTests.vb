@@ -69,6 +69,17 @@ Public Class CustomerDisplayTests
     End Sub
 
     <Fact>
+    Public Sub Code1_AFurtherChangedEventOfTheSameFile_AddsNoSecondLine()
+        Start()
+        Send("{""code"":1,""quantity"":1,""title"":""Kaffee"",""ep"":2.5,""sum"":2.5,""rowid"":1}", Function() f.DGView.RowCount = 1)
+        ' the file's time is set once more, as a write does with its further Changed event
+        File.SetLastWriteTime(Directory.GetFiles(dir, "*.json").Single(), DateTime.Now.AddSeconds(2))
+        Send("{""code"":7,""total"":0,""paymenttype"":,get:0,qrcode:}")
+        Assert.Equal(1, f.DGView.RowCount)
+        Assert.Equal("2,50", f.TxtTotal.Text)
+    End Sub
+
+    <Fact>
     Public Sub Code2_ChangesTheRowOfRowid()
         Start()
         AddTwoLines()
@@ -107,6 +118,7 @@ Public Class CustomerDisplayTests
         Assert.Equal("0,00", f.TxtTotal.Text)
         Assert.Null(f.ActiveMdiChild)
         Assert.True(f.PanelMain.Visible)
+        Assert.True(f.TxtTotal.Visible)
         Assert.Equal("Herzlich Willkommen", f.LblGreeting.Text)
     End Sub
 
@@ -192,6 +204,7 @@ Public Class CustomerDisplayTests
             Send("{""code"":4,""rowid"":0}", Function() f.DGView.RowCount = 0)
             Assert.True(f.PicScreenBack.Visible)
             Assert.False(f.PanelHead.Visible)
+            Assert.False(f.PanelMain.Visible)
         Finally
             Registry.CurrentUser.DeleteSubKey(RegKey, False)
             k.Close()

@@ -87,6 +87,13 @@ Public Class TresorLogTests
         Assert.True(log.GetOpenTransaktionNo(12))
         Assert.Equal({"Kasse", "Ende"}, {log.ProgFunktion, log.LogInfo})
         Assert.Equal(#3/2/2026 11:00:00#, log.TSEStartTrans)
+        ' a transaction written without ProgFunktion and LogInfo
+        log.ColLogDatenSave_Anlegen() : log.TSETransactNo = 13 : log.ProgFunktion = Nothing : log.LogInfo = Nothing
+        log.ColLogDatenSave_Fill("3")
+        Assert.True(log.TSELogWrite())
+        Assert.True(log.GetOpenTransaktionNo(13))
+        Assert.Equal({Nothing, Nothing}, {log.ProgFunktion, log.LogInfo})
+        Assert.Empty(w.Texts)
     End Sub
 
     <Fact>

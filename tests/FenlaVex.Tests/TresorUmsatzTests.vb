@@ -146,6 +146,10 @@ Public Class TresorUmsatzTests
         Verkauf("U-1", 10, 5.5)
         Assert.True(t.TSE_KassenBeleg(s))
         Assert.Equal("Beleg^10.00_5.50_0.00_0.00_0.00^15.50:Bar", s)
+        ' a second header: the string holds the amounts of one header, as it holds its payment
+        t.UmBruttoVollMwSt = 4 : t.UmBruttoRedMwSt = 0 : t.BarUnbar = 0 : t.ColUmsatzStamm_Fill("2")
+        Assert.True(t.TSE_KassenBeleg(s))
+        Assert.Equal("Beleg^4.00_0.00_0.00_0.00_0.00^4.00:Unbar", s)
     End Sub
 
     <Fact>

@@ -42,8 +42,8 @@ Public Class TseTests
 
     Private Function CheckInit(t As Till, ByRef messageID As Int16, Optional ByRef serial As String = Nothing,
                                Optional ByRef cert As String = Nothing, Optional ByRef pubKey64 As String = Nothing,
-                               Optional ByRef expiry As DateTime = Nothing) As Boolean
-        Return t.Tse.CheckTSEInitialize(t.KassenID, TimeAdminPIN, AdminPIN, messageID, Nothing, Nothing, Nothing, Nothing, Nothing,
+                               Optional ByRef expiry As DateTime = Nothing, Optional admin As String = AdminPIN) As Boolean
+        Return t.Tse.CheckTSEInitialize(t.KassenID, TimeAdminPIN, admin, messageID, Nothing, Nothing, Nothing, Nothing, Nothing,
                                         serial, Nothing, pubKey64, Nothing, Nothing, cert, expiry)
     End Function
 
@@ -75,6 +75,28 @@ Public Class TseTests
 
             Assert.True(CheckInit(t, messageID))
             Assert.Equal(26S, messageID)
+            Close(t)
+            Assert.Empty(w.Texts)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub CheckTSEInitialize_FailsWhenTheDeviceRefusesMappingOrInitialize()
+        Using w As New DialogWatcher()
+            ' a second till on an initialised TSE, with a wrong Admin PIN: the device refuses the mapping
+            Dim t = OpenTill()
+            t.KassenID = "KASSE002"
+            Dim messageID As Int16
+            Assert.False(CheckInit(t, messageID, admin:="99999"))
+            Assert.Equal(35S, messageID)
+            Close(t)
+
+            ' pin state 5 (PINs still in transport state) with the Admin login blocked: Initialize is refused
+            t = OpenTill(init:=False)
+            Close(t)
+            File.WriteAllText(t.Drive & "se-state.txt", "pinState=5" & vbLf & "adminRetries=0" & vbLf)
+            Assert.True(t.Tse.TSE_Open(t.Drive, t.ProgPath, Nothing))
+            Assert.False(CheckInit(t, messageID))
             Close(t)
             Assert.Empty(w.Texts)
         End Using
