@@ -16,6 +16,11 @@ Public Class frmKomp
     End Sub
 #End Region
 
+    ''' <summary>A view taken out of pMaster is not shown again, so it is disposed.</summary>
+    Private Sub PMaster_ControlRemoved(sender As Object, e As ControlEventArgs) Handles pMaster.ControlRemoved
+        e.Control.Dispose()
+    End Sub
+
     ''' <summary>Startet als Default die UserControl-Wartung</summary>
     Private Sub FrmForm1(sender As Object, e As EventArgs) Handles Me.Load
         Try
@@ -29,9 +34,6 @@ Public Class frmKomp
 
     Private Sub BtnWartung_Click(sender As Object, e As EventArgs) Handles btnWartung.Click
         Try
-            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
-                alt.Dispose()
-            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New uctl_comparedb())
             pMaster.Visible = True
@@ -42,9 +44,6 @@ Public Class frmKomp
 
     Private Sub BtnExport_Click(sender As Object, e As EventArgs) Handles btnExport.Click
         Try
-            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
-                alt.Dispose()
-            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New uctl_tableexport())
             pMaster.Visible = True
@@ -55,9 +54,6 @@ Public Class frmKomp
 
     Private Sub BtnExportPruef_Click(sender As Object, e As EventArgs) Handles btnExportPruef.Click
         Try
-            For Each alt As Control In pMaster.Controls.OfType(Of Control).ToArray()
-                alt.Dispose()
-            Next
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New Uctl_exportpruef())
             pMaster.Visible = True
