@@ -110,12 +110,17 @@ Public Class ProgStartTests
 
     ' --- Auto backup ---------------------------------------------------------------------------
 
+    ''' <summary>Makes the auto backup due, into this folder.</summary>
+    Private Shared Sub SicherungFaellig(lauf As CashProLauf, sPfad As String)
+        lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sPfad)
+    End Sub
+
     <Fact>
     Public Sub Datensicherung_faellig_schreibtVerschluesseltesZip()
         Using lauf As New CashProLauf
             Dim sSicherung = lauf.Basis & "/Sicherung"
             Directory.CreateDirectory(sSicherung)
-            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
+            SicherungFaellig(lauf, sSicherung)
             lauf.Starten()
             Assert.True(lauf.Warten(Function() lauf.Datum("BackupDate") = Heute))
             Using zip = ZipFile.Read(sSicherung & "/Sicherung_" & Heute.ToString("dd") & ".zip")
@@ -135,7 +140,7 @@ Public Class ProgStartTests
         Using lauf As New CashProLauf
             Dim sSicherung = lauf.Basis & "/Sicherung"
             Directory.CreateDirectory(sSicherung)
-            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
+            SicherungFaellig(lauf, sSicherung)
             File.Delete(lauf.DB & "DatInventur_be.mdb")
             lauf.Starten("en_US.UTF-8") ' month first
             lauf.Bestaetigen("Datensicherung")
@@ -147,7 +152,7 @@ Public Class ProgStartTests
         Using lauf As New CashProLauf
             Dim sSicherung = lauf.Basis & "/Sicherung"
             Directory.CreateDirectory(sSicherung & "/Sicherung_" & Heute.ToString("dd") & ".zip") ' the copy out of tmp fails
-            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), sSicherung)
+            SicherungFaellig(lauf, sSicherung)
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("DatUmsatz_Archiv.accdb wird gesichert", File.ReadAllText(sSicherung & "/BackupLog.txt"))
@@ -157,7 +162,7 @@ Public Class ProgStartTests
     <Fact>
     Public Sub Fehler_landenImErrorlogUndInFrmFehlermeldung()
         Using lauf As New CashProLauf
-            lauf.Sql(lauf.BackendDB, "UPDATE tblOptionen SET AutoBackup = 1, BackupDate = @p0, BackupPfad = @p1", Heute.AddDays(-1), lauf.Basis & "/fehlt")
+            SicherungFaellig(lauf, lauf.Basis & "/fehlt")
             lauf.Starten()
             Assert.NotNull(lauf.Fenster("CashPro - Fehlermeldung"))
             Assert.Contains("fehlt", File.ReadAllText(lauf.Ordner & "Errorlog.txt"))
