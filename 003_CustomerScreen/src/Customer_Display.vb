@@ -412,7 +412,7 @@ Partial Public Class Customer_Display
             Dim sTotal As String = "0"
             Dim nRow As Integer = 0
             Dim sAmount As String
-            Dim sDec_Separat As Int16 = 3
+            Dim iDecimals As Int16 = 3
             Dim sPaymenttype As String = Nothing
             Dim cGet As Decimal = Nothing
             Dim cTotal As Decimal = Nothing
@@ -475,10 +475,10 @@ Partial Public Class Customer_Display
                 For n = 1 To 3
                     If Microsoft.VisualBasic.Strings.Right(sAmount, 1) = 0 Then
                         sAmount = Microsoft.VisualBasic.Strings.Left(sAmount, Len(sAmount) - 1)
-                        sDec_Separat -= 1
+                        iDecimals -= 1
                     End If
                 Next
-                sAmount = Format(cAmount, "N" & sDec_Separat)
+                sAmount = Format(cAmount, "N" & iDecimals)
             Else
                 sAmount = "0"
             End If
