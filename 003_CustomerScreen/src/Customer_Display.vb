@@ -436,23 +436,23 @@ Partial Public Class Customer_Display
 
             ' The result is a dictionary read late-bound by key. A missing key throws, the whole
             ' message is dropped, and the catch below shows the stack trace.
-            Dim oJsonString = New JavaScriptSerializer().Deserialize(Of Object)(sJsonString)
-            Dim iCode As Integer = oJsonString("code")
+            Dim oJson = New JavaScriptSerializer().Deserialize(Of Object)(sJsonString)
+            Dim iCode As Integer = oJson("code")
 
             ' Codes 1 and 2, and also zero or negative codes, must carry quantity, title, ep, sum
             ' and rowid. rowid is 1-based: a rowid of 3 becomes grid index 2.
             If iCode <= 2 Then
-                cAmount = oJsonString("quantity")
-                sTitle = oJsonString("title")
-                sEP = Format(oJsonString("ep"), "N2")
-                sTotal = Format(oJsonString("sum"), "N2")
-                nRow = oJsonString("rowid") - 1
+                cAmount = oJson("quantity")
+                sTitle = oJson("title")
+                sEP = Format(oJson("ep"), "N2")
+                sTotal = Format(oJson("sum"), "N2")
+                nRow = oJson("rowid") - 1
             End If
 
             ' Codes 3 and 4 must carry rowid, even though a clear never uses it. A rowid of 0
             ' stays 0 and so addresses the first row.
             If iCode > 2 And iCode < 5 Then
-                nRow = oJsonString("rowid")
+                nRow = oJson("rowid")
                 If nRow > 0 Then
                     nRow = nRow - 1
                 End If
@@ -461,10 +461,10 @@ Partial Public Class Customer_Display
             ' Every code from 5 upward must carry total, paymenttype, get and qrcode. This applies
             ' to 6 and 7 as well, although each uses at most one of them.
             If iCode >= 5 Then
-                cTotal = oJsonString("total")
-                sPaymenttype = oJsonString("paymenttype")
-                cGet = oJsonString("get")
-                sQRCode = oJsonString("qrcode")
+                cTotal = oJson("total")
+                sPaymenttype = oJson("paymenttype")
+                cGet = oJson("get")
+                sQRCode = oJson("qrcode")
             End If
 
             ' This drops up to three trailing zeros from the quantity. For 2.500 the loop removes
