@@ -542,9 +542,9 @@ Partial Public Class Customer_Display
         Try
             ' Any other id leaves the greeting unchanged.
             Select Case iID
-                Case 1
+                Case WelcomeText.Begruessung
                     Me.LblGreeting.Text = "Herzlich Willkommen"
-                Case 2
+                Case WelcomeText.NachKauf
                     Me.LblGreeting.Text = "Vielen Dank"
             End Select
 
