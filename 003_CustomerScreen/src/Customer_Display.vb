@@ -484,7 +484,7 @@ Partial Public Class Customer_Display
             End If
 
             Select Case iCode
-                Case (1)
+                Case 1
                     BackgroundImage_Show(False)
                     ' The row index is not used here; a new line is always appended at the end.
                     DataGridRow_Add(0, sAmount, sTitle, sEP, sTotal)
