@@ -342,9 +342,9 @@ Partial Public Class Customer_Display
             ' The change due is worked out from the two rounded texts shown on screen. For a total
             ' of 12.34 and 20.00 handed over, it shows 7.66.
             Dim cMoney As Decimal = newMDIChild.TxtGet.Text
-            Dim cTotal2 As Decimal = newMDIChild.TxtTotal.Text
+            Dim cTotalShown As Decimal = newMDIChild.TxtTotal.Text
 
-            newMDIChild.TxtRefund.Text = Format(cMoney - cTotal2, "C2")
+            newMDIChild.TxtRefund.Text = Format(cMoney - cTotalShown, "C2")
             Me.DGView.Visible = False
 
             Me.PanelMain.Visible = False
