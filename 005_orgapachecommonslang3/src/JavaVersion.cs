@@ -54,11 +54,11 @@ namespace org.apache.commons.lang3
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		[global::IKVM.Attributes.SignatureAttribute("(FLjava/lang/String;)V")]
 		[global::IKVM.Attributes.LineNumberTableAttribute(new byte[] { 39, 106, 104, 104 })]
-		private JavaVersion(string a, int b, float c, string d)
-			: base(a, b)
+		private JavaVersion(string constantName, int ordinal, float value, string versionText)
+			: base(constantName, ordinal)
 		{
-			this.value = c;
-			this.name = d;
+			this.value = value;
+			this.name = versionText;
 			GC.KeepAlive(this);
 		}
 	    
