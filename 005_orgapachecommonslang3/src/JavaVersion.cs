@@ -64,43 +64,43 @@ namespace org.apache.commons.lang3
 	    
 		[MethodImpl(MethodImplOptions.NoInlining)]
 		[global::IKVM.Attributes.LineNumberTableAttribute(new byte[] { 82, 109, 102, 109, 102, 109, 102, 109, 102, 109, 102, 109, 102, 109, 102, 109, 102, 109, 134 })]
-		internal static global::org.apache.commons.lang3.JavaVersion get(string a)
+		internal static global::org.apache.commons.lang3.JavaVersion get(string versionText)
 		{
 			// Matching is exact, case-sensitive whole-text equality. "1.7.0" or " 1.7" match
 			// nothing and fall through to null.
-			if(global::java.lang.String.instancehelper_equals("0.9", (object) a))
+			if(global::java.lang.String.instancehelper_equals("0.9", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java0_9;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.1", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.1", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_1;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.2", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.2", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_2;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.3", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.3", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_3;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.4", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.4", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_4;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.5", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.5", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_5;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.6", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.6", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_6;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.7", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.7", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_7;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.8", (object) a))
+			if(global::java.lang.String.instancehelper_equals("1.8", (object) versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_8;
 			}
@@ -111,10 +111,10 @@ namespace org.apache.commons.lang3
 	    
 		[global::IKVM.Attributes.LineNumberTableAttribute((ushort) 119)]
 		[MethodImpl(MethodImplOptions.NoInlining)]
-		internal static global::org.apache.commons.lang3.JavaVersion getJavaVersion(string a)
+		internal static global::org.apache.commons.lang3.JavaVersion getJavaVersion(string versionText)
 		{
 			// Same as get, including null for text it does not know.
-			return global::org.apache.commons.lang3.JavaVersion.get(a);
+			return global::org.apache.commons.lang3.JavaVersion.get(versionText);
 		}
 	    
 		public override string toString()
