@@ -68,39 +68,39 @@ namespace org.apache.commons.lang3
 		{
 			// Matching is exact, case-sensitive whole-text equality. "1.7.0" or " 1.7" match
 			// nothing and fall through to null.
-			if(global::java.lang.String.instancehelper_equals("0.9", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("0.9", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java0_9;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.1", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.1", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_1;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.2", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.2", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_2;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.3", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.3", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_3;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.4", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.4", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_4;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.5", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.5", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_5;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.6", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.6", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_6;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.7", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.7", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_7;
 			}
-			if(global::java.lang.String.instancehelper_equals("1.8", (object) versionText))
+			if(global::java.lang.String.instancehelper_equals("1.8", versionText))
 			{
 				return global::org.apache.commons.lang3.JavaVersion.java1_8;
 			}
