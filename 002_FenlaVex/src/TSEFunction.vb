@@ -314,7 +314,6 @@ Public Class TSEFunction
     ''' that folder.
     ''' </summary>
     Public Sub TimerElapsed(ByVal sender As Object, ByVal e As ElapsedEventArgs)
-        Dim certResult As String = Nothing
         Try
             Using w As System.IO.StreamWriter = File.CreateText(My.Settings.TSEPath & conSmartReaderFile)
             End Using
@@ -365,11 +364,10 @@ Public Class TSEFunction
         ByRef dCertExpirationDate As DateTime
         ) As Boolean
 
-        Dim certResult As String = Nothing
         CheckTSEInitialize = False
         Dim iPinState As Byte = 0
         Dim CheckPin
-        Dim iRefOpenTransactCount As Int16 = 0
+        Dim iCertificateMessage As Int16 = 0
 
         Try
             TSELogWritetoFile("Function:", "***CheckTSEInitialize***")
@@ -412,7 +410,7 @@ Public Class TSEFunction
                 End If
                 ' The certificate is fetched only in the 0 and 15 branches. After state 5,
                 ' sCertificate keeps whatever the caller passed in.
-                sCertificate = TSE_CertificattoBase64(iRefOpenTransactCount)
+                sCertificate = TSE_CertificattoBase64(iCertificateMessage)
             ElseIf iPinState = 15 Then
                 If Not TSE_Initialisieren(sAdmin, sTimeAdmin) Then Exit Function
 
@@ -435,7 +433,7 @@ Public Class TSEFunction
                     RefMessageID = 35
                     Exit Function
                 End If
-                sCertificate = TSE_CertificattoBase64(iRefOpenTransactCount)
+                sCertificate = TSE_CertificattoBase64(iCertificateMessage)
             ElseIf iPinState = 5 Then
                 If Not TSE_InitialonlyPIN(sAdmin, sTimeAdmin) Then Exit Function
 
@@ -461,7 +459,6 @@ Public Class TSEFunction
         AdminPinReset = False
         Dim CheckPin
         Dim iPinState As Byte
-        Dim certResult As String = Nothing
         Try
             TSELogWritetoFile("Function:", "***AdminPinReset***")
             ' Überprüfen ob der Pin bereits gesetzt wurde
@@ -502,7 +499,6 @@ Public Class TSEFunction
         TimeAdminPinReset = False
         Dim CheckPin
         Dim iPinState As Byte
-        Dim certResult As String = Nothing
         Try
             TSELogWritetoFile("Function:", "**TimeAdminPinReset***")
             ' Überprüfen ob der Pin bereits gesetzt wurde
@@ -581,7 +577,7 @@ Public Class TSEFunction
             'Aufruf vom Library nicht as function ansprechen nur Prozeduren oder Methoden ansprechen 
             '_____________________________________________________________________________________
             Dim iPinState As Byte
-            Dim bolRetTSE_CheckInitialisiert As Boolean
+            Dim bolRetTSE_UpdateTime As Boolean
 
             '-----------------------------------
             TSELogWritetoFile("Function:", "**TSE_CashLoad***")
@@ -623,9 +619,9 @@ Public Class TSEFunction
             sImplVersString = Native.GetImplementationVersionString()
             TSELogWritetoFile("GetImplementationVersionString:", sImplVersString)
             '-----------------------------------
-            bolRetTSE_CheckInitialisiert = TSE_UpdateTime(sTimeAdminPIN)
+            bolRetTSE_UpdateTime = TSE_UpdateTime(sTimeAdminPIN)
 
-            If bolRetTSE_CheckInitialisiert = False Then Exit Function
+            If bolRetTSE_UpdateTime = False Then Exit Function
 
             '-----------------------------------
             CheckPin = Native.GetLifeCycleState()
@@ -637,9 +633,8 @@ Public Class TSEFunction
 
             ' Sizes come from the device in bytes and are converted to megabytes with two
             ' decimals, e.g. 5,242,880 bytes becomes 5.00.
-            Dim lngNumber1 As Long = CheckPin.sizeofmemory()
-            BytesToMegabytes(lngNumber1)
-            dblAvailableMemory = BytesToMegabytes(lngNumber1)
+            Dim lngMemoryBytes As Long = CheckPin.sizeofmemory()
+            dblAvailableMemory = BytesToMegabytes(lngMemoryBytes)
             TSELogWritetoFile("Log-Size:", dblAvailableMemory)
 
             '-----------------------------------
@@ -651,8 +646,8 @@ Public Class TSEFunction
             CheckPin = Native.GetTotalLogMemory()
             TSELogWritetoFile("GetTotalLogMemory:", CheckPin.sizeofmemory)
 
-            lngNumber1 = CheckPin.sizeofmemory()
-            dblTotalLogMemory = BytesToMegabytes(lngNumber1)
+            lngMemoryBytes = CheckPin.sizeofmemory()
+            dblTotalLogMemory = BytesToMegabytes(lngMemoryBytes)
             TSELogWritetoFile("Log-Size:", dblTotalLogMemory)
 
             '-----------------------------------
@@ -718,24 +713,24 @@ Public Class TSEFunction
 
             TSELogWritetoFile("Function:", "**TSE_StartTransaction***")
 
-            Dim BSITransactNo
-            BSITransactNo = Native.StartTransaction(InKassenID, Nothing, "", Nothing)
-            If BSITransactNo.ReturnCode = Native.SeReturnCode.ExecutionOk Then
-                OutStartTime = UnixTimeStampToLocalTime(BSITransactNo.logtime)
-                OutSerialNo = WriteHexBytes("", BSITransactNo.serialNumber)
-                OutSigCounter = BSITransactNo.signatureCounter
-                OutSignatur = Convert.ToBase64String(BSITransactNo.signaturevalue).ToString
+            Dim tseStartRec
+            tseStartRec = Native.StartTransaction(InKassenID, Nothing, "", Nothing)
+            If tseStartRec.ReturnCode = Native.SeReturnCode.ExecutionOk Then
+                OutStartTime = UnixTimeStampToLocalTime(tseStartRec.logtime)
+                OutSerialNo = WriteHexBytes("", tseStartRec.serialNumber)
+                OutSigCounter = tseStartRec.signatureCounter
+                OutSignatur = Convert.ToBase64String(tseStartRec.signaturevalue).ToString
                 TSELogWritetoFile("Start-Function:", sProgFunction)
                 TSELogWritetoFile("Signatur:", OutSignatur)
                 ' The caller must keep this number, because TSE_FinishTransaction closes the
                 ' transaction by it.
-                OutTransactionNo = BSITransactNo.transactionNumber
+                OutTransactionNo = tseStartRec.transactionNumber
                 TSELogWritetoFile("TransactionNumber:", OutTransactionNo)
                 TSELogWritetoFile("LogTime-LocalTime:", OutStartTime)
 
             Else
-                OutMessage = BSITransactNo.ReturnCode.ToString
-                TSELogWritetoFile("StartTransaction:", BSITransactNo.ReturnCode.ToString)
+                OutMessage = tseStartRec.ReturnCode.ToString
+                TSELogWritetoFile("StartTransaction:", tseStartRec.ReturnCode.ToString)
                 Exit Function
             End If
 
@@ -769,25 +764,25 @@ Public Class TSEFunction
             TSELogWritetoFile("TransactionNo: ", iTransactionNo)
             TSELogWritetoFile("ProcessData: ", sProcessData)
             TSELogWritetoFile("sProcessType: ", sProcessType)
-            Dim tseFinisahRec
+            Dim tseFinishRec
             ' The process data is signed as its UTF-8 bytes, so the caller must rebuild exactly
             ' the same string to check the signature.
-            tseFinisahRec = Native.FinishTransaction(sKassenID, iTransactionNo, Encoding.UTF8.GetBytes(sProcessData), sProcessType, Nothing)
-            If (tseFinisahRec.ReturnCode = Native.SeReturnCode.ExecutionOk) Then
-                OutFinishTrans = UnixTimeStampToLocalTime(tseFinisahRec.logTime)
-                OutSerialNo = WriteHexBytes("", tseFinisahRec.serialNumber)
-                OutSigCounter = tseFinisahRec.signatureCounter
-                OutSignatur = Convert.ToBase64String(tseFinisahRec.signaturevalue).ToString
-                OutMessage = tseFinisahRec.ReturnCode.ToString
+            tseFinishRec = Native.FinishTransaction(sKassenID, iTransactionNo, Encoding.UTF8.GetBytes(sProcessData), sProcessType, Nothing)
+            If (tseFinishRec.ReturnCode = Native.SeReturnCode.ExecutionOk) Then
+                OutFinishTrans = UnixTimeStampToLocalTime(tseFinishRec.logTime)
+                OutSerialNo = WriteHexBytes("", tseFinishRec.serialNumber)
+                OutSigCounter = tseFinishRec.signatureCounter
+                OutSignatur = Convert.ToBase64String(tseFinishRec.signaturevalue).ToString
+                OutMessage = tseFinishRec.ReturnCode.ToString
 
 
                 TSELogWritetoFile("LogTime:", OutFinishTrans)
                 TSELogWritetoFile("SignatureCounter:", OutSigCounter)
                 TSELogWritetoFile("SignatureValue (Encoding UTF-8 to Base64):", OutSignatur)
-                TSELogWritetoFile("SignatureValue:", WriteHexBytes("", tseFinisahRec.signaturevalue))
+                TSELogWritetoFile("SignatureValue:", WriteHexBytes("", tseFinishRec.signaturevalue))
             Else
-                TSELogWritetoFile("Finish-Transaction:", tseFinisahRec.ReturnCode.ToString)
-                OutMessage = tseFinisahRec.ReturnCode.ToString
+                TSELogWritetoFile("Finish-Transaction:", tseFinishRec.ReturnCode.ToString)
+                OutMessage = tseFinishRec.ReturnCode.ToString
 
                 Exit Function
             End If
@@ -1000,8 +995,8 @@ Public Class TSEFunction
 
                     ' If no entry matched, sExportFile is empty. The read then fails into the
                     ' Catch and the method returns Nothing.
-                    Dim byteFileSring = My.Computer.FileSystem.ReadAllBytes(LogPath & "\TSE\" & sExportFile)
-                    fileString = Convert.ToBase64String(byteFileSring)
+                    Dim certificateBytes = My.Computer.FileSystem.ReadAllBytes(LogPath & "\TSE\" & sExportFile)
+                    fileString = Convert.ToBase64String(certificateBytes)
                     TSELogWritetoFile("Certificates - Base64:", fileString)
                     tarResult = fileString
 
@@ -1129,12 +1124,12 @@ Public Class TSEFunction
             '-----------------------------------
             Dim sHexMapping As String = Nothing
             Dim bolctsMapping As Boolean
-            Dim CTSTimeAdminPIN As Native.GetERSMappingsReturn
-            CTSTimeAdminPIN = Native.GetERSMappings()
+            Dim ersMappings As Native.GetERSMappingsReturn
+            ersMappings = Native.GetERSMappings()
 
-            TSELogWritetoFile("GetERSMappings:", CTSTimeAdminPIN.ReturnCode.ToString)
-            If CTSTimeAdminPIN.ReturnCode = Native.SeReturnCode.ExecutionOk Then
-                sHexMapping = WriteHexBytes("GetERSMappings", CTSTimeAdminPIN.mappingData)
+            TSELogWritetoFile("GetERSMappings:", ersMappings.ReturnCode.ToString)
+            If ersMappings.ReturnCode = Native.SeReturnCode.ExecutionOk Then
+                sHexMapping = WriteHexBytes("GetERSMappings", ersMappings.mappingData)
                 ' The mapping data is read as one character per byte and searched for the register
                 ' ID. An empty ID never counts as mapped and always goes to TSEMapping.
                 If HexToString(sHexMapping).Contains(sKassenID) And Len(sKassenID) > 0 Then
@@ -1220,7 +1215,7 @@ Public Class TSEFunction
     '----------------------------------------------------------------
     Private Function TSE_InitialonlyPIN(ByVal sAdmin As String, ByVal sTimeAdmin As String) As Boolean
 
-        Dim certResult As Object
+        Dim tseResult As Object
 
         ' Empty arrays send zero-length PUKs, so this path sets only the PINs.
         Dim sOnlyAdminPUK() As Byte = {}
@@ -1230,25 +1225,25 @@ Public Class TSEFunction
         Try
             TSELogWritetoFile("Function:", "***TSE_InitialonlyPIN***")
 
-            certResult = Native.InitializePinValues(Encoding.UTF8.GetBytes(sAdmin), sOnlyAdminPUK, Encoding.UTF8.GetBytes(sTimeAdmin), sOnlyTimeAdminPUK)
-            If certResult <> Native.SeReturnCode.ExecutionOk Then
-                TSELogWritetoFile("InitializePinValues:", certResult.ToString)
+            tseResult = Native.InitializePinValues(Encoding.UTF8.GetBytes(sAdmin), sOnlyAdminPUK, Encoding.UTF8.GetBytes(sTimeAdmin), sOnlyTimeAdminPUK)
+            If tseResult <> Native.SeReturnCode.ExecutionOk Then
+                TSELogWritetoFile("InitializePinValues:", tseResult.ToString)
                 Exit Function
             End If
 
-            certResult = Native.AuthenticateUser("Admin", Encoding.UTF8.GetBytes(sAdmin))
-            TSELogWritetoFile("Admin-LogIn:", certResult.authenticationResult.ToString)
+            tseResult = Native.AuthenticateUser("Admin", Encoding.UTF8.GetBytes(sAdmin))
+            TSELogWritetoFile("Admin-LogIn:", tseResult.authenticationResult.ToString)
 
             '------------
-            certResult = Native.Initialize()
-            TSELogWritetoFile("Initialize:", certResult.ToString)
+            tseResult = Native.Initialize()
+            TSELogWritetoFile("Initialize:", tseResult.ToString)
 
-            If certResult <> Native.SeReturnCode.ExecutionOk Then
+            If tseResult <> Native.SeReturnCode.ExecutionOk Then
                 Exit Function
             End If
 
-            certResult = Native.LogOut("Admin")
-            TSELogWritetoFile("Admin-LogOut:", certResult.ToString)
+            tseResult = Native.LogOut("Admin")
+            TSELogWritetoFile("Admin-LogOut:", tseResult.ToString)
             '-------------------------------------------
 
             TSELogWritetoFile("End InitialonlyPIN:", "")
@@ -1284,11 +1279,11 @@ Public Class TSEFunction
                 ' Rounded to the nearest whole second. The device gets UTC seconds since 1970.
                 Dim unixNow As Long = GetCurrentUnixtime()
 
-                Dim ltseInit = Native.UpdateTime(unixNow)
-                If ltseInit = Native.SeReturnCode.ExecutionOk Then
+                Dim ltseUpdateTime = Native.UpdateTime(unixNow)
+                If ltseUpdateTime = Native.SeReturnCode.ExecutionOk Then
                     TSELogWritetoFile("CurrentUnixtime:", unixNow)
                 Else
-                    TSELogWritetoFile("UpdateTime:", ltseInit.ToString)
+                    TSELogWritetoFile("UpdateTime:", ltseUpdateTime.ToString)
                     Exit Function
                 End If
 
@@ -1317,7 +1312,7 @@ Public Class TSEFunction
     Private Function TSEMapping(ByVal sAdminPIN As String, ByVal sKassenID As String, ByVal sHexSerialNumber As String) As Boolean
 
         TSEMapping = False
-        Dim returnCTSInit
+        Dim returnMapping
 
         Try
             TSELogWritetoFile("Function:", "***TSEMapping***")
@@ -1330,10 +1325,10 @@ Public Class TSEFunction
             '-------------------
             'Kassen-Kennung für spez. Kasse via Admin mappen
             'The kernel module has to be logged in as Admin to execute this function.
-            returnCTSInit = Native.MapERStoKey(sKassenID, HexToBytes(sHexSerialNumber))
-            TSELogWritetoFile("MapERStoKey:", returnCTSInit.ToString)
+            returnMapping = Native.MapERStoKey(sKassenID, HexToBytes(sHexSerialNumber))
+            TSELogWritetoFile("MapERStoKey:", returnMapping.ToString)
 
-            If returnCTSInit = Native.SeReturnCode.ExecutionOk Then
+            If returnMapping = Native.SeReturnCode.ExecutionOk Then
                 TSEMapping = True
             End If
 
@@ -1404,11 +1399,11 @@ Public Class TSEFunction
 
             Dim strLogFile As String
             Dim lFileWriter As System.IO.StreamWriter
-            Dim strLogMonth As String = Nothing
+            Dim strLogDay As String = Nothing
 
             'Speicherung täglicher Logeinträge 
-            strLogMonth = Format(Now.Date, "ddMMyy")
-            strLogFile = LogPath & "\DatLogs\TSEFunctionLog_" & strLogMonth & ".txt"
+            strLogDay = Format(Now.Date, "ddMMyy")
+            strLogFile = LogPath & "\DatLogs\TSEFunctionLog_" & strLogDay & ".txt"
 
             lFileWriter = My.Computer.FileSystem.OpenTextFileWriter(strLogFile, True)
             lFileWriter.BaseStream.Seek(0, System.IO.SeekOrigin.End)
@@ -1451,8 +1446,8 @@ Public Class TSEFunction
     ''' "Z".
     ''' </summary>
     Public Function GetQRUTCDateTime(ByVal dLokaltime As DateTime) As String
-        Dim dLocalTime As DateTime = dLokaltime.ToUniversalTime
-        Return String.Format($"{dLocalTime:s}.{dLocalTime.Millisecond:D3}Z")
+        Dim dUTCTime As DateTime = dLokaltime.ToUniversalTime
+        Return String.Format($"{dUTCTime:s}.{dUTCTime.Millisecond:D3}Z")
     End Function
 
     ''' <summary>
@@ -1591,7 +1586,7 @@ Public Class TSEFunction
     End Sub
 
     Public Function Get_OpenTransactionNo(ByRef iOpenTransactCount As Int16) As Boolean
-        Dim objRetVariante
+        Dim openTransactions
         Dim iColcount As Integer = 0
         Get_OpenTransactionNo = False
 
@@ -1602,19 +1597,17 @@ Public Class TSEFunction
 
             Dim transNo As Long = 0
 
-            objRetVariante = Native.GetOpenTransactions()
-            If objRetVariante.ReturnCode = Native.SeReturnCode.ExecutionOk Then
-                For Each b In objRetVariante.transactionNumbers
+            openTransactions = Native.GetOpenTransactions()
+            If openTransactions.ReturnCode = Native.SeReturnCode.ExecutionOk Then
+                For Each b In openTransactions.transactionNumbers
                     transNo = b
-                    Dim someVar As New InitOpenTransactionNoClass()
-                    someVar.iTransactNo = transNo
-                    Dim testVar As InitOpenTransactionNoClass
-                    testVar = someVar
+                    Dim openTransaction As New InitOpenTransactionNoClass()
+                    openTransaction.iTransactNo = transNo
                     iColcount += 1
-                    colOpenTransaction.Add(testVar, iColcount)
+                    colOpenTransaction.Add(openTransaction, iColcount)
                 Next
             Else
-                TSELogWritetoFile("GetOpenTransactions:", objRetVariante.ReturnCode.ToString)
+                TSELogWritetoFile("GetOpenTransactions:", openTransactions.ReturnCode.ToString)
                 Exit Function
             End If
 
@@ -1633,13 +1626,13 @@ Public Class TSEFunction
     End Function
 
     Public Function Get_GetMaxTransactionNo(ByRef lRefTransactionNo As Integer) As Boolean
-        Dim certResult As Object
+        Dim counterResult As Object
         Dim lngTransactNo As Integer
         Get_GetMaxTransactionNo = False
 
         Try
-            certResult = Native.GetTransactionCounter()
-            lngTransactNo = certResult.transactionCounter
+            counterResult = Native.GetTransactionCounter()
+            lngTransactNo = counterResult.transactionCounter
             lRefTransactionNo = lngTransactNo
 
             Get_GetMaxTransactionNo = True
@@ -1656,8 +1649,8 @@ Public Class TSEFunction
         Try
             ' Indexes are 1-based and looked up by string key, as Get_OpenTransactionNo stored
             ' them. The result is read back through OpenTransactNo.
-            Dim ocol As InitOpenTransactionNoClass = CType(colOpenTransaction(CStr(iColIndex)), InitOpenTransactionNoClass)
-            iOpenTransactNo_ = ocol.iTransactNo
+            Dim openTransaction As InitOpenTransactionNoClass = CType(colOpenTransaction(CStr(iColIndex)), InitOpenTransactionNoClass)
+            iOpenTransactNo_ = openTransaction.iTransactNo
         Catch ex As Exception
             MsgBox(Err.Description,
                MsgBoxStyle.Critical,
@@ -1761,22 +1754,22 @@ Public Class TSEFunction
     ''' method returns False without creating it.
     ''' </summary>
     Public Function SetRegistry_USBUnVisible(ByVal lUnisibleID As Integer) As Boolean
-        Dim lngExist As Byte
+        Dim bValueExists As Byte
         SetRegistry_USBUnVisible = False
 
         Try
-            Dim lstrHKLMRoot As String
-            lstrHKLMRoot = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+            Dim lstrPolicyKey As String
+            lstrPolicyKey = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
 
             Dim lregKeyUSB As Microsoft.Win32.RegistryKey
-            lregKeyUSB = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(lstrHKLMRoot)
+            lregKeyUSB = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(lstrPolicyKey)
 
             If lregKeyUSB Is Nothing Then
                 Return False
             Else
                 For Each strKeyname As String In lregKeyUSB.GetValueNames
                     If strKeyname.Trim.ToUpper = "NODRIVES" Then
-                        lngExist = 1
+                        bValueExists = 1
                         Exit For
                     End If
                 Next
@@ -1784,9 +1777,9 @@ Public Class TSEFunction
                 lregKeyUSB.Close()
             End If
 
-            If lngExist = 0 Then
-                lstrHKLMRoot = "HKEY_CURRENT_USER\" & lstrHKLMRoot
-                Microsoft.Win32.Registry.SetValue(lstrHKLMRoot, "NoDrives", lUnisibleID, Microsoft.Win32.RegistryValueKind.DWord)
+            If bValueExists = 0 Then
+                lstrPolicyKey = "HKEY_CURRENT_USER\" & lstrPolicyKey
+                Microsoft.Win32.Registry.SetValue(lstrPolicyKey, "NoDrives", lUnisibleID, Microsoft.Win32.RegistryValueKind.DWord)
             End If
 
             SetRegistry_USBUnVisible = True
@@ -1801,11 +1794,11 @@ Public Class TSEFunction
         USBRegKey_Delete = False
 
         Try
-            Dim lstrHKLMRoot As String
-            lstrHKLMRoot = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
+            Dim lstrPolicyKey As String
+            lstrPolicyKey = "SOFTWARE\Microsoft\Windows\CurrentVersion\Policies\Explorer"
 
             Dim lregKeyUSB As Microsoft.Win32.RegistryKey
-            lregKeyUSB = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(lstrHKLMRoot, True)
+            lregKeyUSB = Microsoft.Win32.Registry.CurrentUser.OpenSubKey(lstrPolicyKey, True)
             ' With throwOnMissing set to True, a missing value throws and the method returns
             ' False. A missing key also ends in the Catch.
             lregKeyUSB.DeleteValue("NoDrives", True)
