@@ -32,7 +32,6 @@ Public Class TresorUmsatz
     Private colTAHashCheck As New Collection
     '
     Public conTresor As New OleDb.OleDbConnection
-    Dim dTimetest As Date
     Private dSaveTime As Date
     ''
     'init Object Klasse für unbekannte Typen!
@@ -453,7 +452,6 @@ Public Class TresorUmsatz
             DBTresorSaveDateTime_ = Nothing
             sUmsatzSignatur_ = Nothing
             DBUmsatzTime_ = Nothing
-            dTimetest = Now
             If AccConnectionOpen(My.Settings.glDBUmsEndPath) Then
                 ' Runs before a number is taken. A failed structure check therefore leaves
                 ' tblBelegNr untouched, and the call returns "Error".
@@ -642,8 +640,8 @@ Public Class TresorUmsatz
             DataComm.ExecuteNonQuery()
             ' Read on the same connection straight after the insert, so @@IDENTITY returns this
             ' row's LfdID.
-            Dim Daid As New OleDb.OleDbCommand("Select @@IDENTITY", conTresor) 'Letzte UmsatzID Schlüssel abfragen
-            iBelegID_ = Daid.ExecuteScalar() 'Letze UmsatzID abfragen
+            Dim cmdIdentity As New OleDb.OleDbCommand("Select @@IDENTITY", conTresor) 'Letzte UmsatzID Schlüssel abfragen
+            iBelegID_ = cmdIdentity.ExecuteScalar() 'Letze UmsatzID abfragen
             ' TaxErrBelegLfdNr was reset to 0 at the top of this function. It only gets a value
             ' once the row exists, so callers see 0 whenever no number was stored.
             TaxErrBelegLfdNr = iBelegID_
@@ -1018,7 +1016,7 @@ Public Class TresorUmsatz
     ''' </summary>
     Private Sub CDatenasTextfile(ds As DataSet, bSaveArt As Byte, bolSuccess As Boolean)
         '
-        Dim oFile, sPFadDir, sPfadDDatei As String
+        Dim sLogDate, sPFadDir, sPfadDDatei As String
         Dim sLogLine As String
         sLogLine = Nothing
         Dim oStreamWriter As StreamWriter
@@ -1100,13 +1098,10 @@ Public Class TresorUmsatz
                 sLogLine = sLogLine & vbNewLine & "---------------------------------------------------------"
             End If
 
-            oFile = Nothing
-            oFile = Format(Now.Date(), "ddMMyyyy")
+            sLogDate = Format(Now.Date(), "ddMMyyyy")
 
-            Dim exeVerzeichnis As String = My.Settings.ProgPath
-
-            sPFadDir = exeVerzeichnis
-            sPfadDDatei = sPFadDir & "\DatLogs\UmsatzLog" & oFile & ".txt"
+            sPFadDir = My.Settings.ProgPath
+            sPfadDDatei = sPFadDir & "\DatLogs\UmsatzLog" & sLogDate & ".txt"
             ' Opened for appending, so all saves of one day share one file.
             oStreamWriter = My.Computer.FileSystem.OpenTextFileWriter(sPfadDDatei, True)
             oStreamWriter.BaseStream.Seek(0, System.IO.SeekOrigin.End)
@@ -1296,7 +1291,7 @@ Public Class TresorUmsatz
     Public Sub ColTSE_Fill(ByVal sID As String)
         Try
             'TSE-Ausgliederung
-            Dim tr3 As New InitTSEClass With {
+            Dim trTSE As New InitTSEClass With {
                     .iTSEID = TSEID_,
                     .iTSEStartTrans = TSEStartTrans_,
                     .iTSEFinishTrans = TSEFinishTrans_,
@@ -1308,7 +1303,7 @@ Public Class TresorUmsatz
                     .iTSEProcessTypID = TSEProcessTypeID_,
                     .iTSEProcessData = TSEProcessData_
                 }
-            colTSE.Add(tr3, sID)
+            colTSE.Add(trTSE, sID)
         Catch ex As Exception
             DBTresorSaveString_ = "Error"
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler In - ColTSE_Fill")
@@ -1360,48 +1355,48 @@ Public Class TresorUmsatz
     ''' </summary>
     Public Sub ColUmsatzDetail_Fill(ByVal sID As String)
         Try
-            Dim tr3 As New InitUmsatzDetailClass
-            tr3.iUmDetailID = sUmDetailID_
-            tr3.iDetailGuid = sDetailGuid_
-            tr3.iArtikelNr = sArtikelNr_
-            tr3.iArtikelbezeichnung = sArtikelbezeichnung_
-            tr3.iMenge = dMenge_
-            tr3.iMwStID = iMwStID_
-            tr3.iEPBrutto = cEPBrutto_
-            tr3.iArtikelID = iArtikelID_
-            tr3.iGesamtNetto = cGesamtNetto_
-            tr3.iGesamtBrutto = cGesamtBrutto_
-            tr3.iRabattBetrag = cRabattBetrag_
-            tr3.iSonderpreis = bolSonderpreis_
-            tr3.iSonderposten = bSonderposten_
-            tr3.iWarengruppe = intWarengruppe_
-            tr3.iSonderpreisDiff = cSonderpreisDiff_
-            tr3.iMemoText = sMemoText_
-            tr3.iZahlungsart = intZahlungsart_
-            tr3.iEinheit = sEinheit_
-            tr3.iLieferscheinNr = sLieferscheinNr_
-            tr3.iUZA = intUZA_
-            tr3.iKontoNr = sKontoNr_
-            tr3.iGegenkonto = sGegenkonto_
-            tr3.iRabattSatz = dRabattSatz_
-            tr3.iInfoZusatz = sInfoZusatz_
-            tr3.iAGroesse = sAGroesse_
-            tr3.iAZusatz = sAZusatz_
-            tr3.iEK = CDec(cEK_)
-            tr3.iBestellNr = sBestellNr_
-            tr3.iErlaeuterungen = sErlaeuterungen_
-            tr3.iEPNetto = CDec(cEPNetto_)
-            tr3.iVMPAddOn = sVMPAddOn_
-            tr3.iVMPArtikel = bolVMPArtikel_
-            tr3.iDatevBuSchluessel = sDatevBuSchluessel_
-            tr3.iDatevKostStell1 = sDatevKostStell1_
-            tr3.iAutoRoundBu = bolAutoRoundBu_
-            tr3.iRetour = bolRetour_
-            tr3.lSetID = lSetID_
-            tr3.iSortField = iSortField_
-            tr3.iTaxTresDetailID = lTaxUmDetailID_
-            tr3.iProcessID = ProcessID_
-            colUmsatzDetail.Add(tr3, sID)
+            Dim trDetail As New InitUmsatzDetailClass
+            trDetail.iUmDetailID = sUmDetailID_
+            trDetail.iDetailGuid = sDetailGuid_
+            trDetail.iArtikelNr = sArtikelNr_
+            trDetail.iArtikelbezeichnung = sArtikelbezeichnung_
+            trDetail.iMenge = dMenge_
+            trDetail.iMwStID = iMwStID_
+            trDetail.iEPBrutto = cEPBrutto_
+            trDetail.iArtikelID = iArtikelID_
+            trDetail.iGesamtNetto = cGesamtNetto_
+            trDetail.iGesamtBrutto = cGesamtBrutto_
+            trDetail.iRabattBetrag = cRabattBetrag_
+            trDetail.iSonderpreis = bolSonderpreis_
+            trDetail.iSonderposten = bSonderposten_
+            trDetail.iWarengruppe = intWarengruppe_
+            trDetail.iSonderpreisDiff = cSonderpreisDiff_
+            trDetail.iMemoText = sMemoText_
+            trDetail.iZahlungsart = intZahlungsart_
+            trDetail.iEinheit = sEinheit_
+            trDetail.iLieferscheinNr = sLieferscheinNr_
+            trDetail.iUZA = intUZA_
+            trDetail.iKontoNr = sKontoNr_
+            trDetail.iGegenkonto = sGegenkonto_
+            trDetail.iRabattSatz = dRabattSatz_
+            trDetail.iInfoZusatz = sInfoZusatz_
+            trDetail.iAGroesse = sAGroesse_
+            trDetail.iAZusatz = sAZusatz_
+            trDetail.iEK = CDec(cEK_)
+            trDetail.iBestellNr = sBestellNr_
+            trDetail.iErlaeuterungen = sErlaeuterungen_
+            trDetail.iEPNetto = CDec(cEPNetto_)
+            trDetail.iVMPAddOn = sVMPAddOn_
+            trDetail.iVMPArtikel = bolVMPArtikel_
+            trDetail.iDatevBuSchluessel = sDatevBuSchluessel_
+            trDetail.iDatevKostStell1 = sDatevKostStell1_
+            trDetail.iAutoRoundBu = bolAutoRoundBu_
+            trDetail.iRetour = bolRetour_
+            trDetail.lSetID = lSetID_
+            trDetail.iSortField = iSortField_
+            trDetail.iTaxTresDetailID = lTaxUmDetailID_
+            trDetail.iProcessID = ProcessID_
+            colUmsatzDetail.Add(trDetail, sID)
         Catch ex As Exception
             DBTresorSaveString_ = "Error"
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler In - colUmsatzDetail_Fill")
@@ -1413,34 +1408,34 @@ Public Class TresorUmsatz
     ''' </summary>
     Public Sub ColUmsatzReDetail_Fill(ByVal sID As String)
         Try
-            Dim tr3 As New InitUmsatzReDetailClass
-            tr3.iReUID = sUmsatzID_
-            tr3.iReAdresse = sReAdresse_
-            tr3.iAufbewahrHinweis = bolAufbewahrHinweis_
-            tr3.iKdnUIDNummer = sKdnUIDNummer_
-            tr3.iSkonto = dSkonto_
-            tr3.iSkontoTageA = intSkontoTageA_
-            tr3.iSkontoTageB = intSkontoTageB_
-            tr3.iZahlungsinfo = sZahlungsinfo_
-            tr3.iKdnInfoText = sKdnInfoText_
-            tr3.iBetragErhalten = bolBetragErhalten_
-            tr3.iEKRechnung = bEKRechnung_
-            tr3.iKdnNr = sKdnNr_
-            tr3.iVATReversed = bolVATReversed_
-            tr3.iLiefDatum = dLiefDatum_
-            tr3.iProjektnummer = sProjektnummer_
-            tr3.iBestelltDurch = sBestelltDurch_
-            tr3.iKdnAnrede = KdnAnrede_
-            tr3.iKdnFirma = KdnFirma_
-            tr3.iKdnName = KdnName_
-            tr3.iKdnVorname = KdnVorname_
-            tr3.iKdnStrasse = KdnStrasse_
-            tr3.iKdnPLZ = KdnPLZ_
-            tr3.iKdnOrt = KdnOrt_
-            tr3.iKdnCountry = KdnCountry_
-            tr3.iKundentyp = Kundentyp_
-            tr3.iKdnAdressZusatz = KdnAdressZusatz_
-            colUmsatzReDetails.Add(tr3, sID)
+            Dim trReDetail As New InitUmsatzReDetailClass
+            trReDetail.iReUID = sUmsatzID_
+            trReDetail.iReAdresse = sReAdresse_
+            trReDetail.iAufbewahrHinweis = bolAufbewahrHinweis_
+            trReDetail.iKdnUIDNummer = sKdnUIDNummer_
+            trReDetail.iSkonto = dSkonto_
+            trReDetail.iSkontoTageA = intSkontoTageA_
+            trReDetail.iSkontoTageB = intSkontoTageB_
+            trReDetail.iZahlungsinfo = sZahlungsinfo_
+            trReDetail.iKdnInfoText = sKdnInfoText_
+            trReDetail.iBetragErhalten = bolBetragErhalten_
+            trReDetail.iEKRechnung = bEKRechnung_
+            trReDetail.iKdnNr = sKdnNr_
+            trReDetail.iVATReversed = bolVATReversed_
+            trReDetail.iLiefDatum = dLiefDatum_
+            trReDetail.iProjektnummer = sProjektnummer_
+            trReDetail.iBestelltDurch = sBestelltDurch_
+            trReDetail.iKdnAnrede = KdnAnrede_
+            trReDetail.iKdnFirma = KdnFirma_
+            trReDetail.iKdnName = KdnName_
+            trReDetail.iKdnVorname = KdnVorname_
+            trReDetail.iKdnStrasse = KdnStrasse_
+            trReDetail.iKdnPLZ = KdnPLZ_
+            trReDetail.iKdnOrt = KdnOrt_
+            trReDetail.iKdnCountry = KdnCountry_
+            trReDetail.iKundentyp = Kundentyp_
+            trReDetail.iKdnAdressZusatz = KdnAdressZusatz_
+            colUmsatzReDetails.Add(trReDetail, sID)
         Catch ex As Exception
             DBTresorSaveString_ = "Error"
             MsgBox(Err.Description, MsgBoxStyle.Critical, "Fehler In - colUmsatzDetail_Fill")
