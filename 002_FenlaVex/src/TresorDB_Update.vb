@@ -121,7 +121,7 @@ Public Class TresorDB_Update
         Dim MySqlT As String
 
         Try
-            Dim cmd2 As New System.Data.OleDb.OleDbCommand
+            Dim cmdUpdate As New System.Data.OleDb.OleDbCommand
 
             ' The database is opened with the password kept in the application settings. The path
             ' is inserted into the connection string as plain text.
@@ -130,21 +130,21 @@ Public Class TresorDB_Update
             MyConnT.Open()
             ' One command object serves every row of the loop. Only its parameters change between
             ' rows.
-            cmd2.Connection = MyConnT
+            cmdUpdate.Connection = MyConnT
 
             If colUpdate.Count > 0 Then
                 For Each iUpdate As InitUpdateClass In colUpdate
                     MySqlT = "UPDATE tblUmsatz SET tblUmsatz.UserID = @UserID WHERE tblUmsatz.Umsatz_ID = @UmsatzID"
-                    cmd2.CommandText = MySqlT
+                    cmdUpdate.CommandText = MySqlT
                     ' OLE DB binds parameters by position, not by name. The Add order must follow
                     ' the order of the ? placeholders in the SQL: UserID first, then UmsatzID.
-                    cmd2.Parameters.Add(New OleDbParameter("@UserID", iUpdate.iUserID))
-                    cmd2.Parameters.Add(New OleDbParameter("@UmsatzID", iUpdate.iUmsatzID))
-                    cmd2.ExecuteNonQuery()
+                    cmdUpdate.Parameters.Add(New OleDbParameter("@UserID", iUpdate.iUserID))
+                    cmdUpdate.Parameters.Add(New OleDbParameter("@UmsatzID", iUpdate.iUmsatzID))
+                    cmdUpdate.ExecuteNonQuery()
                     ' Clear the parameters because the command is reused. Without this, the next
                     ' row would append a third and fourth parameter, and positions 1 and 2 would
                     ' still hold the previous row's values.
-                    cmd2.Parameters.Clear()
+                    cmdUpdate.Parameters.Clear()
                 Next
             End If
             MyConnT.Close()
@@ -552,15 +552,15 @@ Public Class TresorDB_Update
         Try
             cn.Open()
 
-            Dim cmd1 As New System.Data.OleDb.OleDbCommand
-            cmd1.Connection = cn
+            Dim cmdCopy As New System.Data.OleDb.OleDbCommand
+            cmdCopy.Connection = cn
 
 
             ' Table names go into the SQL as plain text. A name with spaces or brackets has to be
             ' valid as written here.
             sqlString = "SELECT * INTO " & TargetTableName & " FROM [" & SourceDBName & "].[" & SourceTableName & "]"
-            cmd1.CommandText = sqlString
-            cmd1.ExecuteNonQuery()
+            cmdCopy.CommandText = sqlString
+            cmdCopy.ExecuteNonQuery()
 
         Catch ex As OleDbException
             MsgBox(ex.Message, MsgBoxStyle.Critical, "OleDbException")
