@@ -2079,7 +2079,7 @@ Module Native
 
     ' ----- [Function] ---------------------------------------------------------
     '
-    Function GetMaxNumberOfClientsDate() As GetMaxNumberOfClientsReturn
+    Function GetMaxNumberOfClients() As GetMaxNumberOfClientsReturn
         Dim result As GetMaxNumberOfClientsReturn
 
         ' maxNumberClients is written by reference and not reset on failure. It reads 0 if the
