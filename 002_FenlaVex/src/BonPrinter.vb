@@ -126,7 +126,7 @@ Public Class BonPrinter
             Dim p As New EscPosPrinter
             Dim rawData As Byte()
 
-            Dim sTmpText As String = Nothing
+            Dim sFeedAndCut As String = Nothing
 
             p.SetCodepage(EscPosPrinter.PrinterCodepage.Cp1252)
 
@@ -135,14 +135,14 @@ Public Class BonPrinter
             method(p)
 
             For ifeed = 1 To iPaperFeed
-                sTmpText += " " & vbLf & vbCr
+                sFeedAndCut += " " & vbLf & vbCr
             Next
             Threading.Thread.Sleep(200)
-            sTmpText += Chr(27) & "i" & vbCr
+            sFeedAndCut += Chr(27) & "i" & vbCr
 
-            ' sTmpText starts as Nothing; VB string concatenation treats it as empty, so the loop
+            ' sFeedAndCut starts as Nothing; VB string concatenation treats it as empty, so the loop
             ' needs no initial value.
-            p.Write(sTmpText, Encoders.iso8859_1)
+            p.Write(sFeedAndCut, Encoders.iso8859_1)
             rawData = p.GetCurrentBuffer
 
             Using printer = New RawPrinter(sBonPrinterName)
