@@ -82,26 +82,26 @@ Public Class frmKomp
     End Sub
 
     Private Function FDBEngine120Install_Check() As Boolean
-        Dim functionReturnValue As Boolean = False
+        Dim bInstalliert As Boolean = False
         Dim sPath As String = Nothing
-        Dim MS_ODBC_PString As String = Nothing
+        Dim sDBEngine As String = Nothing
 
         Try
             sPath = "HKEY_LOCAL_MACHINE\Software\Classes\DAO.DBEngine.120"
-            MS_ODBC_PString = CStr(Microsoft.Win32.Registry.GetValue(sPath, "", "Nothing"))
+            sDBEngine = CStr(Microsoft.Win32.Registry.GetValue(sPath, "", "Nothing"))
 
             ' The "Nothing" default is returned when the key exists without a default value. A
             ' missing key yields Nothing, which Len counts as 0. Both cases count as not
             ' installed.
-            If MS_ODBC_PString = "Nothing" Or Len(MS_ODBC_PString) = 0 Then
+            If sDBEngine = "Nothing" Or Len(sDBEngine) = 0 Then
             Else
-                functionReturnValue = True
+                bInstalliert = True
             End If
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbNewLine & ex.StackTrace)
         End Try
 
-        Return functionReturnValue
+        Return bInstalliert
     End Function
 
     Private Sub BtnOnlineSupport_Click(sender As Object, e As EventArgs) Handles BtnOnlineSupport.Click
