@@ -22,7 +22,7 @@ Public Class frmKomp
     End Sub
 
     ''' <summary>Startet als Default die UserControl-Wartung</summary>
-    Private Sub FrmForm1(sender As Object, e As EventArgs) Handles Me.Load
+    Private Sub FrmKomp_LoadWartung(sender As Object, e As EventArgs) Handles Me.Load
         Try
             pMaster.Controls.Clear()
             pMaster.Controls.Add(New uctl_comparedb())
