@@ -9,9 +9,9 @@ Module modKomp
     ''' logged through Fehlerbehandlung and gives False.
     ''' </summary>
     Public Function CompactDatabase(ByVal CurrentDatabasePath As String, ByVal NewDatabasePath As String) As Boolean
-        Dim bErr As Boolean
+        Dim bOK As Boolean
 
-        bErr = False
+        bOK = False
         Try
             Dim jetEngine As JRO.JetEngine = New JRO.JetEngine()
             Dim srcConnStr As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & CurrentDatabasePath & ";"
@@ -22,13 +22,13 @@ Module modKomp
             ' The target path must not exist yet, otherwise the engine throws and the result
             ' stays False.
             jetEngine.CompactDatabase(srcConnStr, dstConnStr)
-            bErr = True
+            bOK = True
         Catch Ex As Exception
             ' Fehlermeldung
             Fehlerbehandlung(Now, Ex.Message & vbCrLf & Ex.StackTrace)
         End Try
 
-        CompactDatabase = bErr
+        CompactDatabase = bOK
     End Function
 
     ''' <summary>
@@ -36,9 +36,9 @@ Module modKomp
     ''' in the connect argument.
     ''' </summary>
     Public Function CompactDatabase_AccDB(ByVal CurrentDatabasePath As String, ByVal NewDatabasePath As String, ByVal bPwD As Byte) As Boolean
-        Dim bErr As Boolean
+        Dim bOK As Boolean
 
-        bErr = False
+        bOK = False
         Try
             ' A COMException from DAO is dropped without logging, other exceptions are logged;
             ' both leave the result False.
@@ -48,13 +48,13 @@ Module modKomp
             Else
                 oAccessDbase.CompactDatabase(CurrentDatabasePath, NewDatabasePath, , , ";pwd=YOUR_DB_PASSWORD")
             End If
-            bErr = True
+            bOK = True
         Catch ex As COMException
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbCrLf & ex.StackTrace)
         End Try
 
-        CompactDatabase_AccDB = bErr
+        CompactDatabase_AccDB = bOK
     End Function
 
     ''' <summary>
@@ -62,14 +62,14 @@ Module modKomp
     ''' or unloadable assembly gives False without logging.
     ''' </summary>
     Public Function AccDBKomprimierung() As Boolean
-        Dim bErr As Boolean
-        Dim _1testDAO_bin As String
+        Dim bOK As Boolean
+        Dim sDaoAssembly As String
 
-        bErr = False
-        _1testDAO_bin = "Microsoft.Office.Interop.Access.Dao, Version = 14.0.0.0, Culture = neutral, PublicKeyToken = 71E9BCE111E9429C"
+        bOK = False
+        sDaoAssembly = "Microsoft.Office.Interop.Access.Dao, Version = 14.0.0.0, Culture = neutral, PublicKeyToken = 71E9BCE111E9429C"
         Try
-            Assembly.Load(_1testDAO_bin)
-            bErr = True
+            Assembly.Load(sDaoAssembly)
+            bOK = True
         Catch ex As FileLoadException
             'bis auf Weiteres nichts machen und meckernd ignorieren --> einfach durchlaufen
         Catch ex As FileNotFoundException
@@ -78,7 +78,7 @@ Module modKomp
             Fehlerbehandlung(Now, ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
         End Try
 
-        AccDBKomprimierung = bErr
+        AccDBKomprimierung = bOK
     End Function
 
     ''' <summary>
@@ -87,24 +87,24 @@ Module modKomp
     ''' gives True.
     ''' </summary>
     Public Function UpdateZugriff(ByVal sFilePath As String, ByVal sPCUserAccount As String) As Boolean
-        Dim bErr As Boolean
+        Dim bOK As Boolean
         Dim sLine As String
 
-        bErr = False
+        bOK = False
         Try
             Dim sFilePath_LDB As String = Path.GetDirectoryName(sFilePath) & "\" & "DatDaten_be" & ".ldb"
             If File.Exists(sFilePath_LDB) Then
                 If My.Computer.FileSystem.GetFileInfo(sFilePath_LDB).Length = 64 Then
                     Using fs As Stream = New FileStream(sFilePath_LDB, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                         Dim b(31) As Byte
-                        Dim temp As New System.Text.UTF8Encoding(True)
+                        Dim uniEncoding As New System.Text.UTF8Encoding(True)
                         ' Each 32-byte block is cut at its first null and trailing spaces,
                         ' then compared case-sensitively with the account.
                         While fs.Read(b, 0, b.Length) > 0
-                            sLine = temp.GetString(b)
+                            sLine = uniEncoding.GetString(b)
                             sLine = TrimNullChar(sLine)
                             If sPCUserAccount = sLine Then
-                                bErr = True
+                                bOK = True
                                 Exit While
                             End If
                         End While
@@ -112,35 +112,35 @@ Module modKomp
                     End Using
                 End If
             Else 'Wenn Backenddatenbank-Datei DatDaten_be.ldb nicht existiert aber die Linkdatei CPM-Daten_be.accdb schon (Wenn keine Schreibberechtigung vorhanden)
-                bErr = True
+                bOK = True
             End If
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
         End Try
 
-        UpdateZugriff = bErr
+        UpdateZugriff = bOK
     End Function
 
     ''' <summary>
     ''' True exactly when the lock file DatDaten_be.ldb exists in the folder of sFilePath.
     ''' </summary>
     Public Function DatenbankOpen(ByVal sFilePath As String) As Boolean
-        Dim bErr As Boolean
+        Dim bOffen As Boolean
 
-        bErr = False
+        bOffen = False
         Try
             Dim sFilePath_SRC As String = Path.GetDirectoryName(sFilePath) & "\" & "DatDaten_be" & ".ldb"
             If File.Exists(sFilePath_SRC) Then
                 Dim lFileSize As Long = My.Computer.FileSystem.GetFileInfo(sFilePath_SRC).Length
-                bErr = True
+                bOffen = True
             Else
-                bErr = False
+                bOffen = False
             End If
         Catch ex As Exception
             Fehlerbehandlung(Now, ex.Message & vbCrLf & vbCrLf & ex.StackTrace)
         End Try
 
-        DatenbankOpen = bErr
+        DatenbankOpen = bOffen
     End Function
 
     ''' <summary>
