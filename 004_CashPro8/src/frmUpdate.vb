@@ -50,7 +50,7 @@ Public Class frmUpdate
         End Try
     End Sub
 
-    Private Sub frmUpdate_(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub frmUpdate_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Try
             cCheckEventUctl = Event_Mangagement()
 

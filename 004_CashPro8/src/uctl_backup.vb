@@ -190,7 +190,7 @@ Public Class uctl_backup
     End Try
   End Sub
 
-  Private Sub frmForm1(sender As Object, e As EventArgs) Handles Me.Load
+  Private Sub uctl_backup_Load(sender As Object, e As EventArgs) Handles Me.Load
     Zip_Files()
   End Sub
 

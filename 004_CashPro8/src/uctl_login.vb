@@ -10,7 +10,7 @@ Public Class uctl_login
         End Set
     End Property
 
-    Private Sub frmForm1(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub uctl_login_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.Load
         'Focus auf User-Namen setzen
         txtLogin.Focus()
     End Sub
