@@ -10,7 +10,7 @@ Module modAccessVersionen
             If Not myKey Is Nothing AndAlso IO.File.Exists(myKey.GetValue("")) Then
                 strMsAccess = myKey.GetValue("")
 
-                VersionsNumber = Diagnostics.FileVersionInfo.GetVersionInfo(strMsAccess).FileMajorPart.ToString
+                VersionsNumber = Diagnostics.FileVersionInfo.GetVersionInfo(strMsAccess).FileMajorPart
                 Select Case VersionsNumber
                     Case 8
                         VersionsString = "Microsoft Access 97"

@@ -267,7 +267,7 @@ ErrorHandler:
                     startInfo.FileName = "explorer"
                     ' Opening the drive root in Explorer is used to reconnect the drive. The
                     ' window is closed again below.
-                    startInfo.Arguments = drive & Convert.ToString("\")
+                    startInfo.Arguments = drive & "\"
 
                     Process.Start(startInfo)
 
@@ -276,7 +276,7 @@ ErrorHandler:
 
                     For Each p As Process In Process.GetProcessesByName("explorer")
 
-                        If (p.MainWindowTitle.EndsWith(Convert.ToString("(") + drive + ")", StringComparison.CurrentCultureIgnoreCase)) Then p.Kill() 'End explorer task of drive (X:)
+                        If (p.MainWindowTitle.EndsWith("(" + drive + ")", StringComparison.CurrentCultureIgnoreCase)) Then p.Kill() 'End explorer task of drive (X:)
 
                     Next
 

@@ -81,7 +81,7 @@ Public Class uctl_login
                 strSql = "select * from tblUser" & " where User = @User"
 
                 Dim myCommand As OleDbCommand = New OleDbCommand(strSql, conDatDaten)
-                myCommand.Parameters.Add(New OleDbParameter("@User", CType(txtLogin.Text, String)))
+                myCommand.Parameters.Add(New OleDbParameter("@User", txtLogin.Text))
                 rsDb = myCommand.ExecuteReader()
 
                 While rsDb.Read()
