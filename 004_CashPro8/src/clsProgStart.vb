@@ -274,14 +274,14 @@ Public Class clsProgStart
     Public Sub KassensoftwareCashPro_Start()
         Try
             'a_2000 Start
-            Dim istrPath As String = My.Settings.AccessPath
-            Dim StartlockPath As String = GetPath()
+            Dim sAccessPfad As String = My.Settings.AccessPath
+            Dim sProgPfad As String = GetPath()
 
             'Proggy starten
             Dim prog = New Process()
             ' The database path is quoted so a folder with spaces still reaches Access as one
             ' argument.
-            prog.StartInfo = New ProcessStartInfo(istrPath, Chr(34) + StartlockPath + "cashpro8.accdb" + Chr(34) + " /Runtime")
+            prog.StartInfo = New ProcessStartInfo(sAccessPfad, Chr(34) + sProgPfad + "cashpro8.accdb" + Chr(34) + " /Runtime")
             prog.StartInfo.WindowStyle = ProcessWindowStyle.Normal
             prog.Start()
 

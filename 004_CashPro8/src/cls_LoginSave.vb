@@ -9,7 +9,7 @@ Public Class cls_LoginSave
         Dim conT_Netz As OleDb.OleDbConnection
         Dim myCmdT_Netz As OleDb.OleDbCommand
         Dim strTempPath As String
-        Dim strTempStr As String
+        Dim strSql As String
 
         conT_Netz = New OleDb.OleDbConnection
         strTempPath = Nothing
@@ -24,9 +24,9 @@ Public Class cls_LoginSave
             End If
             conT_Netz = New OleDbConnection("Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & strTempPath & "")
 
-            strTempStr = "DELETE * FROM tblNetzwerk_tmp WHERE PCID = @PCID"
+            strSql = "DELETE * FROM tblNetzwerk_tmp WHERE PCID = @PCID"
 
-            myCmdT_Netz = New OleDbCommand(strTempStr, conT_Netz)
+            myCmdT_Netz = New OleDbCommand(strSql, conT_Netz)
             With myCmdT_Netz
                 ' OleDb binds parameters by position, not by name. This @PCID stays on the command
                 ' and fills the first INSERT placeholder, so the later parameters must follow the

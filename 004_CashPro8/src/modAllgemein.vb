@@ -103,11 +103,11 @@ ErrorHandler:
         Try
 
             Dim sPath As Object
-            Dim strTemp As Object
+            Dim strZeitstempel As Object
 
-            strTemp = Strings.Replace(CStr(Now), ".", "")
-            strTemp = Strings.Replace(strTemp, " ", "")
-            strTemp = Strings.Replace(strTemp, ":", "")
+            strZeitstempel = Strings.Replace(CStr(Now), ".", "")
+            strZeitstempel = Strings.Replace(strZeitstempel, " ", "")
+            strZeitstempel = Strings.Replace(strZeitstempel, ":", "")
 
             sPath = System.IO.Path.GetDirectoryName(sBackEndDB) & "\"
 
@@ -117,7 +117,7 @@ ErrorHandler:
                     ' DatLog.accdb.
                     Rename(sPath & "DatLog.accdb", sPath & "DatLog_" & iYearOld & ".accdb")
                 Else
-                    Rename(sPath & "DatLog.accdb", sPath & "DatLog_" & strTemp & ".accdb")
+                    Rename(sPath & "DatLog.accdb", sPath & "DatLog_" & strZeitstempel & ".accdb")
                 End If
 
                 FileSystem.FileCopy(Application.StartupPath & "\tmp\DatLog_leer.accdb", sPath & "DatLog.accdb")
@@ -207,7 +207,7 @@ ErrorHandler:
         Try
 
             Dim sZeile() As String
-            Dim iZeile As Integer
+            Dim iWert As Integer
 
             sZeile = sResult.Split(New String() {vbCr, vbLf}, System.StringSplitOptions.RemoveEmptyEntries)
 
@@ -215,28 +215,28 @@ ErrorHandler:
             For Each z As String In sZeile
 
                 If InStr(z, "\\") <> 0 And InStr(z, ":") <> 0 And InStr(z, "OK") = 0 Then
-                    Dim sTemp As String
-                    Dim sTemp2 As String
+                    Dim sLaufwerk As String
+                    Dim sFreigabe As String
                     Dim wert() As String
 
                     ' In Array splitten
                     wert = z.Split(New String() {" "}, System.StringSplitOptions.RemoveEmptyEntries)
 
-                    sTemp = ""
-                    sTemp2 = ""
-                    For iZeile = 0 To wert.Count - 1
-                        If InStr(wert(iZeile), ":") <> 0 Then
-                            sTemp = wert(iZeile)
+                    sLaufwerk = ""
+                    sFreigabe = ""
+                    For iWert = 0 To wert.Count - 1
+                        If InStr(wert(iWert), ":") <> 0 Then
+                            sLaufwerk = wert(iWert)
                         End If
 
-                        If InStr(wert(iZeile), "\\") <> 0 Then
-                            sTemp2 = wert(iZeile)
+                        If InStr(wert(iWert), "\\") <> 0 Then
+                            sFreigabe = wert(iWert)
 
                         End If
                     Next
                     ' Mit der passenden Selektion vergleichen
-                    If sDrive = sTemp Then
-                        Map(sTemp)
+                    If sDrive = sLaufwerk Then
+                        Map(sLaufwerk)
                     End If
 
                 End If

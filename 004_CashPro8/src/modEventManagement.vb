@@ -1,6 +1,6 @@
 Module modEventManagement
 
-    Private _obj As clsSystemCheckEvent = Nothing
+    Private _cSystemCheckEvent As clsSystemCheckEvent = Nothing
 
 
     ''' <summary>
@@ -9,11 +9,11 @@ Module modEventManagement
     Public Function Event_Mangagement() As clsSystemCheckEvent
         ' The first call creates the instance and later calls return it, so raisers and
         ' subscribers share one object.
-        If _obj Is Nothing Then
+        If _cSystemCheckEvent Is Nothing Then
 
-            _obj = New clsSystemCheckEvent
+            _cSystemCheckEvent = New clsSystemCheckEvent
         End If
-        Return _obj
+        Return _cSystemCheckEvent
 
     End Function
 End Module
