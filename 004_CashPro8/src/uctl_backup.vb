@@ -195,11 +195,9 @@ Public Class uctl_backup
   End Sub
 
   Private Sub txtStatus_TextChanged_1(sender As Object, e As EventArgs) Handles txtStatus.TextChanged
-    Dim tmpValue As Integer
     ' Val gives 0 for non-numeric text. Values outside Minimum..Maximum (default 0..100) make the
     ' ProgressBar throw.
-    tmpValue = CInt(Val(txtStatus.Text))
-    ProgressBar1.Value = tmpValue
+    ProgressBar1.Value = CInt(Val(txtStatus.Text))
   End Sub
 
   Private Sub BackupLock_Delete(sLockFile As String)
